@@ -1,0 +1,6 @@
+''' <summary>
+''' Declares no members or behaviour.
+''' </summary>
+Public Class Class1
+
+End Class
