@@ -1,0 +1,40 @@
+Namespace DAL_WELNONO
+    ''' <summary>
+    ''' Look-ups of the internal account master screens.
+    ''' </summary>
+    Public Class DALINTAcctMaster
+        Private ReadOnly objDB As New clsWELNONO
+
+        ''' <summary>
+        ''' The product's name, "" when the product is unknown.
+        ''' </summary>
+        Public Function FnChkProductID(ByVal strUniqueID As String, ByVal strPrdID As String) As String
+            Return objDB.FnExecScalar("SELECT PrdName FROM SAM_tPrdMst WHERE PrdID = @p0", strPrdID)
+        End Function
+
+        ''' <summary>
+        ''' "-1" when the GL head is mapped to the product, "0" when it is not.
+        ''' </summary>
+        Public Function FnChkHeadCode(ByVal strUniqueID As String, ByVal strPrdID As String, ByVal strGLHeadID As String) As String
+            Return objDB.FnExecScalar("SELECT CASE WHEN EXISTS (SELECT 1 FROM SAM_tPrdGLHead WHERE PrdID = @p0 AND GLHeadId = @p1) THEN '-1' ELSE '0' END", strPrdID, strGLHeadID)
+        End Function
+    End Class
+End Namespace
+
+Namespace DAL_INTACCTS
+    ''' <summary>
+    ''' The relaxation screen's look-ups: those of DALINTAcctMaster.
+    ''' </summary>
+    Public Class DAL_RelaxationLSO
+        Inherits DAL_WELNONO.DALINTAcctMaster
+    End Class
+End Namespace
+
+Namespace INTACCTS.DAL
+    ''' <summary>
+    ''' The account status screen's look-ups: those of DALINTAcctMaster.
+    ''' </summary>
+    Public Class DAL_ChngAcctStatus
+        Inherits DAL_WELNONO.DALINTAcctMaster
+    End Class
+End Namespace
