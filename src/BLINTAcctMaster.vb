@@ -70,8 +70,8 @@ Public Class BLINTAcctMaster
             Dim ErrObj(2) As String
             Dim ValueArray(2) As String
             Dim strOutPara(2) As String
-            ' "-1" means passed and "0" means failed. ErrObj tracks branch and account checks;
-            ' ValueArray tracks the product check.
+            ' "-1" means passed and "0" means failed. strOutPara tracks the branch check, ErrObj
+            ' the account check and ValueArray the product check.
             ErrObj(0) = "-1"
             ValueArray(0) = "-1"
 
@@ -94,7 +94,7 @@ Public Class BLINTAcctMaster
             Dim FlgValue As Boolean
             FlgValue = objSAMCommon.FnIsValidBrId(struniqueid, strBrID, strOprBrID, strMnuID)
             If Not FlgValue Then
-                ErrObj(0) = "0"
+                strOutPara(0) = "0"
                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V012", "Validation", objttdev.FNReadResource("V012", strLang, "MSG"), "")
             End If
 
@@ -139,8 +139,8 @@ Public Class BLINTAcctMaster
                 ErrObj(0) = "0"
             End If
 
-            ' A failure in either flag fails the whole call.
-            If ErrObj(0) = "0" Or ValueArray(0) = "0" Then
+            ' A failure in any flag fails the whole call.
+            If ErrObj(0) = "0" Or ValueArray(0) = "0" Or strOutPara(0) = "0" Then
                 strOutPara(0) = "0"
             Else
                 strOutPara(0) = "-1"

@@ -75,7 +75,7 @@ Public Class BL_EducationAid
             Isvalid_Branch = objclscommon.FnIsValidBrId(struniqueid, StrBrID, strOprBrID, strMnuID)
             If Isvalid_Branch = True Then
             Else
-                arrData(0) = "0"
+                strOutput(0) = "0"
                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V012",
                                              "Validation", objttdev.FNReadResource("V012", strLang, "MSG"), "")
             End If
@@ -118,9 +118,9 @@ Public Class BL_EducationAid
             Else
                 arrData(0) = "0"
             End If
-            ' If either flag is "0", the whole record fails; messages from all failed checks go
+            ' If any flag is "0", the whole record fails; messages from all failed checks go
             ' back together.
-            If (arrData(0) = "0") Or (objArrDataValid(0) = "0") Then
+            If (arrData(0) = "0") Or (objArrDataValid(0) = "0") Or (strOutput(0) = "0") Then
                 strOutput(0) = "0"
             Else : strOutput(0) = "-1"
             End If

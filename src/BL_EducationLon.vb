@@ -75,7 +75,7 @@ Public Class BL_Educationlon
             Isvalid_Branch = objclscommon.FnIsValidBrId(struniqueid, StrBrID, strOprBrID, strMnuID)
             If Isvalid_Branch = True Then
             Else
-                arrData(0) = "0"
+                strOutput(0) = "0"
                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V012",
                                              "Validation", objttdev.FNReadResource("V012", strLang, "MSG"), "")
             End If
@@ -117,9 +117,9 @@ Public Class BL_Educationlon
             Else
                 arrData(0) = "0"
             End If
-            ' One "0" in either flag fails the record; messages from every failed check are
+            ' One "0" in any flag fails the record; messages from every failed check are
             ' returned together.
-            If (arrData(0) = "0") Or (objArrDataValid(0) = "0") Then
+            If (arrData(0) = "0") Or (objArrDataValid(0) = "0") Or (strOutput(0) = "0") Then
                 strOutput(0) = "0"
             Else : strOutput(0) = "-1"
             End If

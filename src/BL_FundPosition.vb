@@ -65,8 +65,8 @@ Public Class BL_FundPosition
             Dim Msg, prdname As String
             Dim strTblName As String
 
-            ' result tracks the product check, while strResult tracks the account check. Either
-            ' one set to "0" fails the reply.
+            ' IntResult tracks the branch check, result the product check and strResult the
+            ' account check. Any one set to "0" fails the reply.
             strResult(0) = "-1"
             result(0) = "-1"
 
@@ -92,7 +92,7 @@ Public Class BL_FundPosition
 
             If blChk = True Then
             Else
-                strResult(0) = "0"
+                IntResult(0) = "0"
                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V012", "Validation", objttdev.FNReadResource("V012", strLang, "MSG"), "")
             End If
 
@@ -131,8 +131,8 @@ Public Class BL_FundPosition
                 strResult(0) = "0"
             End If
 
-            ' The reply fails if either flag is "0".
-            If strResult(0) = "0" Or result(0) = "0" Then
+            ' The reply fails if any flag is "0".
+            If strResult(0) = "0" Or result(0) = "0" Or IntResult(0) = "0" Then
                 IntResult(0) = "0"
             Else
                 IntResult(0) = "-1"

@@ -46,8 +46,8 @@ Public Class BL_MedicalAid
             Dim bRet(2), sRet(2) As String
 
 
-            ' bRet tracks the branch and account checks and sRet tracks the product check. "-1"
-            ' means passed.
+            ' strret tracks the branch check, bRet the account check and sRet the product check.
+            ' "-1" means passed.
             bRet(0) = "-1"
             sRet(0) = "-1"
 
@@ -71,7 +71,7 @@ Public Class BL_MedicalAid
             bIsValidBrID = objSAMCommon.FnIsValidBrId(struniqueid, brID, strOprBrID, strMnuID)
             If bIsValidBrID Then
             Else
-                bRet(0) = "0"
+                strret(0) = "0"
                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V012", "Validation", objttdev.FNReadResource("V012", strLang, "MSG"), "")
             End If
 
@@ -113,7 +113,7 @@ Public Class BL_MedicalAid
             End If
 
             ' Any failed check fails the whole call.
-            If bRet(0) = "0" Or sRet(0) = "0" Then
+            If bRet(0) = "0" Or sRet(0) = "0" Or strret(0) = "0" Then
                 strret(0) = "0"
             Else
                 strret(0) = "-1"

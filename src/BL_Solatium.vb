@@ -99,7 +99,7 @@ Public Class BL_Solatium
             blnValidBrnId = objSAMDAL.FnIsValidBrId(struniqueid, strBrnID, strOprBrID, strMnuID)
             If blnValidBrnId = True Then
             Else
-                strReturnValue(0) = "0"
+                strValDtChk(0) = "0"
                 strerrmsg = objttxml.FuncAppendMessage(strerrmsg, "V012", "Validation", objttdev.FNReadResource("V012", strLang, "MSG"), "")
             End If
 
@@ -157,8 +157,9 @@ Public Class BL_Solatium
                 strReturnValue(0) = "0"
             End If
 
-            ' Folds the product flag and the account flag into the one flag the caller reads.
-            If (strReturnValue(0) = "0") Or (strAcctHead(0) = "0") Then
+            ' Folds the branch (strValDtChk), product and account flags into the one flag the
+            ' caller reads.
+            If (strReturnValue(0) = "0") Or (strAcctHead(0) = "0") Or (strValDtChk(0) = "0") Then
 
                 strReturnValue(0) = "0"
             Else

@@ -67,7 +67,7 @@ Public Class BL_Topscores
             strRetVal = New String(2) {}
             strAcctName = New String(2) {}
             strBsnThrData = New String(2) {}
-            ' Status flags use "-1" for pass and "0" for fail, and both start at pass.
+            ' Status flags use "-1" for pass and "0" for fail; a refused branch marks strRetVal.
             strBsnThrData(0) = "-1"
             strAcctName(0) = "-1"
             ' All later steps read ColnEntVar and dsKeyFlds as loaded by this parse.
@@ -93,7 +93,7 @@ Public Class BL_Topscores
             ' pass.
             If isValidBrID = True Then
             Else
-                strBsnThrData(0) = "0"
+                strRetVal(0) = "0"
                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V012", "Validation", objttdev.FNReadResource("V012", strLang, "MSG"))
             End If
             Dim strPrdID As String = dsKeyFlds.Tables(0).Rows(0).Item("PrdID")
@@ -133,7 +133,7 @@ Public Class BL_Topscores
             Else
                 strBsnThrData(0) = "0"
             End If
-            If strBsnThrData(0) = "0" Or strAcctName(0) = "0" Then
+            If strBsnThrData(0) = "0" Or strAcctName(0) = "0" Or strRetVal(0) = "0" Then
                 strRetVal(0) = "0"
             Else
                 strRetVal(0) = "-1"
