@@ -77,14 +77,14 @@ Namespace INTACCTS.BL
                 dsHdrDet = FnBuildHdrXML(strUniqueID, strBsnsXML, strOprBrID)
 
 
-                For inti = 0 To dsHdrDet.Tables(0).Rows.Count 'Only Checking whether all key field values are same
+                For inti = 0 To dsHdrDet.Tables(0).Rows.Count - 1 'Only Checking whether all key field values are same
                     'Check whether the operating office is same as branch
                     Dim BolIsValidBrId As Boolean
                     Dim objCom As New DAL_SAMCommon
 
                     ' Fails with V012 when the header branch is not valid for the operating branch
                     ' under this menu.
-                    BolIsValidBrId = objCom.FnIsValidBrId(strUniqueID, CStr(dsHdrDet.Tables(0).Rows(0)("BrID")), strOprBrID, strMnuID)
+                    BolIsValidBrId = objCom.FnIsValidBrId(strUniqueID, CStr(dsHdrDet.Tables(0).Rows(inti)("BrID")), strOprBrID, strMnuID)
                     If BolIsValidBrId Then
 
                     Else
@@ -94,7 +94,7 @@ Namespace INTACCTS.BL
                     End If
 
                     'Check whether Product is exists in Mb_ApplicationProduct table
-                    If objBLVldn.Fn_sSelProductName(strUniqueID, CStr(dsHdrDet.Tables(0).Rows(0)("PrdID"))) = "" Then
+                    If objBLVldn.Fn_sSelProductName(strUniqueID, CStr(dsHdrDet.Tables(0).Rows(inti)("PrdID"))) = "" Then
                         ' An empty product name means the product lookup found nothing.
                         StrLclRet(0) = "0"
                     End If
@@ -107,7 +107,7 @@ Namespace INTACCTS.BL
 
                     ' An empty result means no account matches this branch, product and account
                     ' ID.
-                    If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, CStr(dsHdrDet.Tables(0).Rows(0)("BrID")), CStr(dsHdrDet.Tables(0).Rows(0)("PrdID")), CStr(dsHdrDet.Tables(0).Rows(0)("AcctID"))) = "" Then
+                    If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, CStr(dsHdrDet.Tables(0).Rows(inti)("BrID")), CStr(dsHdrDet.Tables(0).Rows(inti)("PrdID")), CStr(dsHdrDet.Tables(0).Rows(inti)("AcctID"))) = "" Then
                         StrLclRet(0) = "0"
                     End If
 
@@ -175,7 +175,7 @@ Namespace INTACCTS.BL
                 Dim strHDRelTag As String
                 Dim intTotHdrCnt As Integer
 
-                ' Header columns that the key-field loop reads from row 0.
+                ' Header columns that the key-field loop reads from each row.
                 strHDRelTag = "BrID,PrdID,AcctID"
                 intTotHdrCnt = CInt(dsDep.Tables("TBLCONTROL").Rows(0)("HdrCnt"))
                 'FnXMLToDS

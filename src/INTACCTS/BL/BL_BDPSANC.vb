@@ -111,12 +111,12 @@ Namespace INTACCTS.BL
                 dsHdrDet = FnBuildHdrXML(strUniqueID, strBsnsXML, strOprBrID)
                 'function call to generate the Header detail Dataset
 
-                For inti = 0 To dsHdrDet.Tables(0).Rows.Count
+                For inti = 0 To dsHdrDet.Tables(0).Rows.Count - 1
                     Dim objGenVal As New DAL_SAMCommon
 
                     ' The operating branch and menu id decide whether the entered branch may act.
                     ' A failure adds V012.
-                    If objGenVal.FnIsValidBrId(strUniqueID, dsHdrDet.Tables(0).Rows(0).Item("BrID"), strOprBrID, strMnuID) = True Then
+                    If objGenVal.FnIsValidBrId(strUniqueID, dsHdrDet.Tables(0).Rows(inti).Item("BrID"), strOprBrID, strMnuID) = True Then
                     Else
                         IntResult = 0
                         StrLclRet(0) = "0"
@@ -126,7 +126,7 @@ Namespace INTACCTS.BL
 
                     End If
                     ' An empty product name means the product was not found.
-                    If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(0).Item("PrdID")) = "" Then
+                    If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(inti).Item("PrdID")) = "" Then
                         StrLclRet(0) = "0"
 
                     End If
@@ -137,7 +137,7 @@ Namespace INTACCTS.BL
                         'function check the inputed product is present in the DB table
                     End If
                     'validating the saving account no
-                    If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(0).Item("BrID"), dsHdrDet.Tables(0).Rows(0).Item("PrdID"), dsHdrDet.Tables(0).Rows(0).Item("AcctID")) = "" Then
+                    If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(inti).Item("BrID"), dsHdrDet.Tables(0).Rows(inti).Item("PrdID"), dsHdrDet.Tables(0).Rows(inti).Item("AcctID")) = "" Then
                         ' An empty result means the account number does not belong to this branch
                         ' and product.
                         StrLclRet(0) = "0"

@@ -92,11 +92,11 @@ Namespace INTACCTS.BL
                 dsHdrDet = FnBuildHdrXML(strUniqueID, strBsnsXML, strOprBrID)
                 'function call to generate the Header detail Dataset
 
-                For inti = 0 To dsHdrDet.Tables(0).Rows.Count
+                For inti = 0 To dsHdrDet.Tables(0).Rows.Count - 1
                     Dim objGenVal As New DAL_SAMCommon
 
                     ' A branch the operator may not act on sets the result to 0 and adds V012.
-                    If objGenVal.FnIsValidBrId(strUniqueID, dsHdrDet.Tables(0).Rows(0).Item("BrID"), strOprBrID, strMnuID) = True Then
+                    If objGenVal.FnIsValidBrId(strUniqueID, dsHdrDet.Tables(0).Rows(inti).Item("BrID"), strOprBrID, strMnuID) = True Then
                     Else
                         IntResult = 0
                         StrLclRet(0) = "0"
@@ -105,7 +105,7 @@ Namespace INTACCTS.BL
 
 
                     End If
-                    If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(0).Item("PrdID")) = "" Then
+                    If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(inti).Item("PrdID")) = "" Then
                         StrLclRet(0) = "0"
 
                     End If
@@ -116,7 +116,7 @@ Namespace INTACCTS.BL
                         'function check the inputed product is present in the DB table
                     End If
                     'validating the saving account no
-                    If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(0).Item("BrID"), dsHdrDet.Tables(0).Rows(0).Item("PrdID"), dsHdrDet.Tables(0).Rows(0).Item("AcctID")) = "" Then
+                    If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(inti).Item("BrID"), dsHdrDet.Tables(0).Rows(inti).Item("PrdID"), dsHdrDet.Tables(0).Rows(inti).Item("AcctID")) = "" Then
                         StrLclRet(0) = "0"
 
 

@@ -78,7 +78,7 @@ Public Class BL_DDCJLARegister
             For inti = 0 To dsHdrDet.Tables(0).Rows.Count - 1
                 Dim objSAMCommon As New DAL_SAMCommon()
 
-                bln = objSAMCommon.FnIsValidBrId(strUniqueID, dsHdrDet.Tables(0).Rows(0)("BrID"), strOprBrID, strMnuID)
+                bln = objSAMCommon.FnIsValidBrId(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("BrID"), strOprBrID, strMnuID)
                 If bln Then
                 Else
                     IntResult = 0
@@ -89,7 +89,7 @@ Public Class BL_DDCJLARegister
 
 
                 ''To check the Product is valid or Not
-                If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(0)("PrdID")) = "" Then
+                If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("PrdID")) = "" Then
                     ' An empty product name counts as an unknown product.
                     StrLclRet(0) = "0"
                 End If
@@ -99,7 +99,7 @@ Public Class BL_DDCJLARegister
                 End If
 
                 ''To check the gl account number is valid or not
-                If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(0)("BrID"), dsHdrDet.Tables(0).Rows(0)("PrdID"), dsHdrDet.Tables(0).Rows(0)("AcctID")) = "" Then
+                If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("BrID"), dsHdrDet.Tables(0).Rows(inti)("PrdID"), dsHdrDet.Tables(0).Rows(inti)("AcctID")) = "" Then
                     ' An empty result counts as an invalid account.
                     StrLclRet(0) = "0"
                 End If

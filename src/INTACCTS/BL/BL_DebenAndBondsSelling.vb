@@ -77,7 +77,7 @@ Public Class BL_DebenAndBondsSelling
             For inti = 0 To dsHdrDet.Tables(0).Rows.Count - 1
                 Dim objSAMCommon As New DAL_SAMCommon()
 
-                bln = objSAMCommon.FnIsValidBrId(strUniqueID, dsHdrDet.Tables(0).Rows(0)("BrID"), strOprBrID, strMnuID)
+                bln = objSAMCommon.FnIsValidBrId(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("BrID"), strOprBrID, strMnuID)
                 If bln Then
                 Else
                     IntResult = 0
@@ -88,7 +88,7 @@ Public Class BL_DebenAndBondsSelling
 
 
                 ''To check the Product is valid or Not
-                If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(0)("PrdID")) = "" Then
+                If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("PrdID")) = "" Then
                     ' An empty product name is taken as an unknown product.
                     StrLclRet(0) = "0"
                 End If
@@ -98,7 +98,7 @@ Public Class BL_DebenAndBondsSelling
                 End If
 
                 ''To check the gl account number is valid or not
-                If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(0)("BrID"), dsHdrDet.Tables(0).Rows(0)("PrdID"), dsHdrDet.Tables(0).Rows(0)("AcctID")) = "" Then
+                If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("BrID"), dsHdrDet.Tables(0).Rows(inti)("PrdID"), dsHdrDet.Tables(0).Rows(inti)("AcctID")) = "" Then
                     ' An empty result is taken as an invalid account.
                     StrLclRet(0) = "0"
                 End If

@@ -76,11 +76,11 @@ Public Class BL_FORECLO
             dsHdrDet = FnBuildHdrXML(strUniqueID, strBsnsXML, strOprBrID)
 
 
-            For inti = 0 To dsHdrDet.Tables(0).Rows.Count
+            For inti = 0 To dsHdrDet.Tables(0).Rows.Count - 1
                 Dim blChk As Boolean
                 Dim objSamDAL As New DAL_SAMCommon
                 ' Fails with V012 when the operator's branch may not act on the record's branch.
-                blChk = objSamDAL.FnIsValidBrId(strUniqueID, dsHdrDet.Tables(0).Rows(0)("BrID"), strOprBrID, strMnuID)
+                blChk = objSamDAL.FnIsValidBrId(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("BrID"), strOprBrID, strMnuID)
                 If blChk = True Then
                 Else
                     IntResult = 0
@@ -89,7 +89,7 @@ Public Class BL_FORECLO
                 End If
 
                 ' An empty product name means the product was not found.
-                If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(0).Item("PrdID")) = "" Then
+                If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(inti).Item("PrdID")) = "" Then
                     StrLclRet(0) = "0"
                 End If
                 If StrLclRet(0) <> "-1" Then
@@ -100,7 +100,7 @@ Public Class BL_FORECLO
 
                 ' An empty result means no account matches this branch, product and account
                 ' number.
-                If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(0)("BrID"), dsHdrDet.Tables(0).Rows(0)("PrdID"), dsHdrDet.Tables(0).Rows(0)("AcctID")) = "" Then
+                If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("BrID"), dsHdrDet.Tables(0).Rows(inti)("PrdID"), dsHdrDet.Tables(0).Rows(inti)("AcctID")) = "" Then
                     StrLclRet(0) = "0"
                 End If
                 If StrLclRet(0) <> "-1" Then

@@ -61,13 +61,13 @@ Public Class BL_FileReviewupto15lakhs
             dsHdrDet = FnBuildHdrXML(strUniqueID, strBsnsXML, strOprBrID)
 
 
-            For inti = 0 To dsHdrDet.Tables(0).Rows.Count
+            For inti = 0 To dsHdrDet.Tables(0).Rows.Count - 1
                 Dim objsamcom As New DAL_SAMCommon
 
 
                 ' Branch access depends on the operator's branch and the menu ID. On failure, V012
                 ' is appended and the result becomes "0".
-                Dim blnFound As Boolean = objsamcom.FnIsValidBrId(strUniqueID, dsHdrDet.Tables(0).Rows(0)("BrID"), strOprBrID, strMnuID)
+                Dim blnFound As Boolean = objsamcom.FnIsValidBrId(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("BrID"), strOprBrID, strMnuID)
                 If blnFound = False Then
                     IntResult = 0
                     StrLclRet(0) = "0"
@@ -76,7 +76,7 @@ Public Class BL_FileReviewupto15lakhs
 
 
                 ' An empty product name means the product is not known.
-                If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(0)("PrdID")) = "" Then
+                If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("PrdID")) = "" Then
                     StrLclRet(0) = "0"
                 End If
                 If StrLclRet(0) <> "-1" Then
@@ -87,7 +87,7 @@ Public Class BL_FileReviewupto15lakhs
 
 
                 ' The account must exist under the given branch and product.
-                If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(0)("BrID"), dsHdrDet.Tables(0).Rows(0)("PrdID"), dsHdrDet.Tables(0).Rows(0)("AcctID")) = "" Then
+                If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("BrID"), dsHdrDet.Tables(0).Rows(inti)("PrdID"), dsHdrDet.Tables(0).Rows(inti)("AcctID")) = "" Then
                     StrLclRet(0) = "0"
                 End If
                 If StrLclRet(0) <> "-1" Then

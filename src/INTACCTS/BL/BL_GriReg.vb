@@ -55,24 +55,24 @@ Public Class BL_GriReg
             'Build the Header XML
             dsHdrDet = New DataSet
             dsHdrDet = FnBuildHdrXML(strUniqueID, strBsnsXML, strOprBrID) 'BrID,PrdID,AcctID
-            For inti = 0 To dsHdrDet.Tables(0).Rows.Count
+            For inti = 0 To dsHdrDet.Tables(0).Rows.Count - 1
                 Dim PObjDAL As New DAL_SAMCommon
                 ' The branch must be valid for the operating branch and this menu.
-                Dim bRet = PObjDAL.FnIsValidBrId(strUniqueID, dsHdrDet.Tables(0).Rows(0).Item("BrID"), strOprBrID, strMnuID)
+                Dim bRet = PObjDAL.FnIsValidBrId(strUniqueID, dsHdrDet.Tables(0).Rows(inti).Item("BrID"), strOprBrID, strMnuID)
                 If bRet = True Then
                 Else
                     IntResult = 0 : StrLclRet(0) = "0"
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V012", "Validation", objTDll.FNReadResource("V012", strLang, "MSG"), "")
                 End If
                 ' An empty product name means the product ID was not found.
-                If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(0).Item("PrdID")) = "" Then StrLclRet(0) = "0"
+                If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(inti).Item("PrdID")) = "" Then StrLclRet(0) = "0"
                 If StrLclRet(0) <> "-1" Then
                     IntResult = 0
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V009", "VALIDATION", objTDll.FNReadResource("V009", strLang, "MSG"), "")
                 End If
                 ' An empty result means no account matches this branch, product and account
                 ' number.
-                If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(0).Item("BrID"), dsHdrDet.Tables(0).Rows(0).Item("PrdID"), dsHdrDet.Tables(0).Rows(0).Item("AcctID")) = "" Then StrLclRet(0) = "0"
+                If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(inti).Item("BrID"), dsHdrDet.Tables(0).Rows(inti).Item("PrdID"), dsHdrDet.Tables(0).Rows(inti).Item("AcctID")) = "" Then StrLclRet(0) = "0"
                 If StrLclRet(0) <> "-1" Then
                     IntResult = 0
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V015", "VALIDATION", objTDll.FNReadResource("V015", strLang, "MSG"), "")

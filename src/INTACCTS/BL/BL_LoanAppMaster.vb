@@ -63,11 +63,11 @@ Public Class BL_LoanAppMaster
             dsHdrDet = New DataSet
             dsHdrDet = FnBuildHdrXML(strUniqueID, strBsnsXML, strOprBrID)
 
-            For inti = 0 To dsHdrDet.Tables(0).Rows.Count
+            For inti = 0 To dsHdrDet.Tables(0).Rows.Count - 1
                 Dim objSamComm As New DAL_SAMCommon
                 ' Branch validity is judged with the operating branch and the menu ID alongside
                 ' the branch ID.
-                Dim blnBrId As Boolean = objSamComm.FnIsValidBrId(strUniqueID, dsHdrDet.Tables(0).Rows(0).Item("BrID"), strOprBrID, strMnuID)
+                Dim blnBrId As Boolean = objSamComm.FnIsValidBrId(strUniqueID, dsHdrDet.Tables(0).Rows(inti).Item("BrID"), strOprBrID, strMnuID)
                 If blnBrId Then
                 Else
                     IntResult = 0
@@ -76,7 +76,7 @@ Public Class BL_LoanAppMaster
                 End If
 
                 ' An empty product name counts as a product that does not exist.
-                If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(0).Item("PrdID")) = "" Then
+                If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(inti).Item("PrdID")) = "" Then
                     StrLclRet(0) = "0"
                 End If
 
@@ -86,7 +86,7 @@ Public Class BL_LoanAppMaster
                 End If
                 ' The account is looked up by branch, product and account together; an empty reply
                 ' counts as not found.
-                If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(0).Item("BrID"), dsHdrDet.Tables(0).Rows(0).Item("PrdID"), dsHdrDet.Tables(0).Rows(0).Item("AcctID")) = "" Then
+                If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(inti).Item("BrID"), dsHdrDet.Tables(0).Rows(inti).Item("PrdID"), dsHdrDet.Tables(0).Rows(inti).Item("AcctID")) = "" Then
                     StrLclRet(0) = "0"
                 End If
                 If Not StrLclRet(0) = "-1" Then

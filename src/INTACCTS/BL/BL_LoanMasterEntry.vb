@@ -51,12 +51,12 @@ Namespace INTACCTS.BL
 
                 dsHdrDet = New DataSet
                 dsHdrDet = FnBuildHdrXML(strUniqueID, strBsnsXML, strOprBrID)
-                For inti = 0 To dsHdrDet.Tables(0).Rows.Count
+                For inti = 0 To dsHdrDet.Tables(0).Rows.Count - 1
 
                     Dim objSAMCommon As New DAL_SAMCommon
                     ' The branch is checked against the operating branch and the menu ID, not on
                     ' its own.
-                    Dim bIsValidBrID As Boolean = objSAMCommon.FnIsValidBrId(strUniqueID, dsHdrDet.Tables(0).Rows(0)("BrID"), strOprBrID, strMnuID)
+                    Dim bIsValidBrID As Boolean = objSAMCommon.FnIsValidBrId(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("BrID"), strOprBrID, strMnuID)
                     If bIsValidBrID Then
                     Else
                         IntResult = 0
@@ -65,7 +65,7 @@ Namespace INTACCTS.BL
                         ' reported together in one message XML.
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V012", "Validation", objTDll.FNReadResource("V012", strLang, "MSG"), "")
                     End If
-                    If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(0)("PrdID")) = "" Then
+                    If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("PrdID")) = "" Then
                         StrLclRet(0) = "0"
                     End If
                     If StrLclRet(0) <> "-1" Then
@@ -74,7 +74,7 @@ Namespace INTACCTS.BL
                     End If
 
                     ''Check the existence of Account Number
-                    If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(0)("BrID"), dsHdrDet.Tables(0).Rows(0)("PrdID"), dsHdrDet.Tables(0).Rows(0)("AcctID")) = "" Then
+                    If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("BrID"), dsHdrDet.Tables(0).Rows(inti)("PrdID"), dsHdrDet.Tables(0).Rows(inti)("AcctID")) = "" Then
                         ' An empty result means no account exists for this branch, product and
                         ' account ID.
                         StrLclRet(0) = "0"

@@ -68,7 +68,7 @@ Namespace INTACCTS.BL
           objDALCom = New DAL_SAMCommon
           ' The branch must be accepted for the operating branch and menu. Otherwise V012 is added
           ' and the result becomes 0.
-          bIsValidBrId = objDALCom.FnIsValidBrId(strUniqueID, dsHdrDet.Tables(0).Rows(0).Item("BrID"), strOprBrID, strMnuID)
+          bIsValidBrId = objDALCom.FnIsValidBrId(strUniqueID, dsHdrDet.Tables(0).Rows(inti).Item("BrID"), strOprBrID, strMnuID)
           If bIsValidBrId Then
           Else
             IntResult = 0
@@ -76,7 +76,7 @@ Namespace INTACCTS.BL
             StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V012", "Validation", objTDll.FNReadResource("V012", strLang, "MSG"), "")
           End If
           ' An empty product name means the product was not found, which adds V009.
-          If (objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(0).Item("PrdID")) = "") Then
+          If (objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(inti).Item("PrdID")) = "") Then
             StrLclRet(0) = "0"
           End If
           If Not (StrLclRet(0) = "-1") Then
@@ -84,7 +84,7 @@ Namespace INTACCTS.BL
             StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V009", "VALIDATION", objTDll.FNReadResource("V009", strLang, "MSG"), "")
           End If
           ' The account is looked up under the same branch and product. An empty reply adds V015.
-          If (objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(0).Item("BrID"), dsHdrDet.Tables(0).Rows(0).Item("PrdID"), dsHdrDet.Tables(0).Rows(0).Item("AcctID")) = "") Then
+          If (objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(inti).Item("BrID"), dsHdrDet.Tables(0).Rows(inti).Item("PrdID"), dsHdrDet.Tables(0).Rows(inti).Item("AcctID")) = "") Then
             StrLclRet(0) = "0"
           End If
           If Not (StrLclRet(0) = "-1") Then

@@ -51,11 +51,11 @@ Public Class BL_PENWAIREG
             strBsnsXML = dsDep.Tables("TBLCONTROL").Rows(0)("BOXML")
             dsHdrDet = New DataSet
             dsHdrDet = FnBuildHdrXML(strUniqueID, strBsnsXML, strOprBrID)
-            For inti = 0 To dsHdrDet.Tables(0).Rows.Count
+            For inti = 0 To dsHdrDet.Tables(0).Rows.Count - 1
                 Dim objSAM As New DAL_INTACCTS.DAL_SAMCommon
                 ' The header branch must be accessible from the operator's branch for this menu,
                 ' or V012 is added.
-                Dim blnSAM As Boolean = objSAM.FnIsValidBrId(strUniqueID, CStr(dsHdrDet.Tables(0).Rows(0)("BrID")), strOprBrID, strMnuID)
+                Dim blnSAM As Boolean = objSAM.FnIsValidBrId(strUniqueID, CStr(dsHdrDet.Tables(0).Rows(inti)("BrID")), strOprBrID, strMnuID)
                 If blnSAM = True Then
                 Else
                     IntResult = 0 : StrLclRet(0) = "0"
@@ -63,13 +63,13 @@ Public Class BL_PENWAIREG
                 End If
 
                 ' An empty product name means the header product was not found.
-                If objBLVldn.Fn_sSelProductName(strUniqueID, CStr(dsHdrDet.Tables(0).Rows(0)("PrdID"))) = "" Then StrLclRet(0) = "0"
+                If objBLVldn.Fn_sSelProductName(strUniqueID, CStr(dsHdrDet.Tables(0).Rows(inti)("PrdID"))) = "" Then StrLclRet(0) = "0"
                 If StrLclRet(0) <> "-1" Then IntResult = 0 : StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V009", "VALIDATION", objTDll.FNReadResource("V009", strLang, "MSG"))
 
 
                 ' An empty result means no such account exists under the header branch and
                 ' product.
-                If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, CStr(dsHdrDet.Tables(0).Rows(0)("BrID")), CStr(dsHdrDet.Tables(0).Rows(0)("PrdID")), CStr(dsHdrDet.Tables(0).Rows(0)("AcctID"))) = "" Then StrLclRet(0) = "0"
+                If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, CStr(dsHdrDet.Tables(0).Rows(inti)("BrID")), CStr(dsHdrDet.Tables(0).Rows(inti)("PrdID")), CStr(dsHdrDet.Tables(0).Rows(inti)("AcctID"))) = "" Then StrLclRet(0) = "0"
                 If StrLclRet(0) <> "-1" Then IntResult = 0 : StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V015", "VALIDATION", objTDll.FNReadResource("V015", strLang, "MSG"))
             Next
             ' The messages go back inside the XML; the caller reads the status from index 0.

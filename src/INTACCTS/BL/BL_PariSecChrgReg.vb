@@ -59,7 +59,7 @@ Namespace INTACCTS.BL
 
           objDALCom = New DAL_SAMCommon
           ' The branch must be allowed for the operating branch and menu. A refusal adds V012.
-          bIsValidBrId = objDALCom.FnIsValidBrId(strUniqueID, dsHdrDet.Tables(0).Rows(0).Item("BrID"), strOprBrID, strMnuID)
+          bIsValidBrId = objDALCom.FnIsValidBrId(strUniqueID, dsHdrDet.Tables(0).Rows(inti).Item("BrID"), strOprBrID, strMnuID)
           If bIsValidBrId Then
           Else
             IntResult = 0
@@ -68,14 +68,14 @@ Namespace INTACCTS.BL
           End If
           ' An empty product name counts as a missing product and adds V009. An empty account
           ' lookup below adds V015.
-          If (objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(0).Item("PrdID")) = "") Then
+          If (objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(inti).Item("PrdID")) = "") Then
             StrLclRet(0) = "0"
           End If
           If Not (StrLclRet(0) = "-1") Then
             IntResult = 0
             StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V009", "VALIDATION", objTDll.FNReadResource("V009", strLang, "MSG"), "")
           End If
-          If (objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(0).Item("BrID"), dsHdrDet.Tables(0).Rows(0).Item("PrdID"), dsHdrDet.Tables(0).Rows(0).Item("AcctID")) = "") Then
+          If (objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(inti).Item("BrID"), dsHdrDet.Tables(0).Rows(inti).Item("PrdID"), dsHdrDet.Tables(0).Rows(inti).Item("AcctID")) = "") Then
             StrLclRet(0) = "0"
           End If
           If Not (StrLclRet(0) = "-1") Then

@@ -102,9 +102,9 @@ Namespace INTACCTS.BL
                 For inti = 0 To (dsHdrDet.Tables(0).Rows.Count) - 1
                     'Validating BranchID with UserBranchid
                     Dim objDALSAMCommon As New DAL_SAMCommon
-                    ' Checks the branch of the first header row against the operating branch and
+                    ' Checks the branch of each header row against the operating branch and
                     ' menu. On failure the V012 message is added to the reply.
-                    blnTmp = objDALSAMCommon.FnIsValidBrId(strUniqueID, CType(dsHdrDet.Tables(0).Rows(0)("BrID"), String), strOprBrID, strMnuID)
+                    blnTmp = objDALSAMCommon.FnIsValidBrId(strUniqueID, CType(dsHdrDet.Tables(0).Rows(inti)("BrID"), String), strOprBrID, strMnuID)
                     If blnTmp Then
                     Else
                         IntResult = 0
@@ -113,7 +113,7 @@ Namespace INTACCTS.BL
                     End If
 
                     'Product validation
-                    If objBLVldn.Fn_sSelProductName(strUniqueID, CType(dsHdrDet.Tables(0).Rows(0)("PrdID"), String)) = "" Then
+                    If objBLVldn.Fn_sSelProductName(strUniqueID, CType(dsHdrDet.Tables(0).Rows(inti)("PrdID"), String)) = "" Then
                         ' An empty product name means the product is unknown, which leads to the
                         ' V009 message below.
                         StrLclRet(0) = "0"
@@ -126,7 +126,7 @@ Namespace INTACCTS.BL
 
                     ' An empty result means no such account number exists under this branch and
                     ' product, which leads to the V015 message.
-                    If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, CType(dsHdrDet.Tables(0).Rows(0)("BrID"), String), CType(dsHdrDet.Tables(0).Rows(0)("PrdID"), String), CType(dsHdrDet.Tables(0).Rows(0)("AcctID"), String)) = "" Then
+                    If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, CType(dsHdrDet.Tables(0).Rows(inti)("BrID"), String), CType(dsHdrDet.Tables(0).Rows(inti)("PrdID"), String), CType(dsHdrDet.Tables(0).Rows(inti)("AcctID"), String)) = "" Then
                         StrLclRet(0) = "0"
                     End If
 

@@ -67,10 +67,10 @@ Public Class BL_STALAPPMAS
             dsHdrDet = New DataSet
             ' FnBuildHdrXML reads dsDep, so dsDep must be filled first, as on the line above.
             dsHdrDet = FnBuildHdrXML(strUniqueID, strBsnsXML, strOprBrID)
-            For inti = 0 To dsHdrDet.Tables(0).Rows.Count
+            For inti = 0 To dsHdrDet.Tables(0).Rows.Count - 1
                 'This function checks the BranchID is in Branch Master
                 objDAL = New DAL_SAMCommon
-                blnValidBrnID = objDAL.FnIsValidBrId(strUniqueID, dsHdrDet.Tables(0).Rows(0)("BrID"), strOprBrID, strMnuID)
+                blnValidBrnID = objDAL.FnIsValidBrId(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("BrID"), strOprBrID, strMnuID)
                 If blnValidBrnID = True Then
                 Else
                     IntResult = 0
@@ -80,7 +80,7 @@ Public Class BL_STALAPPMAS
 
 
                 'this validation function  checks if the ProductName is in the ProductMst else disply this message.
-                If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(0)("PrdID")) = "" Then
+                If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("PrdID")) = "" Then
                     StrLclRet(0) = "0"
                 End If
                 If StrLclRet(0) <> "-1" Then
@@ -89,7 +89,7 @@ Public Class BL_STALAPPMAS
                 End If
 
                 'this validation function  checks if the account number exists else disply this message.
-                If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(0)("BrID"), dsHdrDet.Tables(0).Rows(0)("PrdID"), dsHdrDet.Tables(0).Rows(0)("AcctID")) = "" Then
+                If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("BrID"), dsHdrDet.Tables(0).Rows(inti)("PrdID"), dsHdrDet.Tables(0).Rows(inti)("AcctID")) = "" Then
                     StrLclRet(0) = "0"
                 End If
                 If StrLclRet(0) <> "-1" Then

@@ -56,18 +56,18 @@ Public Class BL_TRANIND
             dsHdrDet = New DataSet
             ' FnBuildHdrXML reads dsDep, so the parse above must come first.
             dsHdrDet = FnBuildHdrXML(strUniqueID, strBsnsXML, strOprBrID)
-            For inti = 0 To dsHdrDet.Tables(0).Rows.Count
+            For inti = 0 To dsHdrDet.Tables(0).Rows.Count - 1
                 Dim blnIsValidBrID As Boolean
                 Dim daISValidBrID As DAL_SAMCommon
                 daISValidBrID = New DAL_SAMCommon
-                blnIsValidBrID = daISValidBrID.FnIsValidBrId(strUniqueID, dsHdrDet.Tables(0).Rows(0).Item("BrID"), strOprBrID, strMnuID)
+                blnIsValidBrID = daISValidBrID.FnIsValidBrId(strUniqueID, dsHdrDet.Tables(0).Rows(inti).Item("BrID"), strOprBrID, strMnuID)
                 If blnIsValidBrID = True Then
                 Else
                     IntResult = 0
                     StrLclRet(0) = "0"
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V012", "Validation", objTDll.FNReadResource("V012", strLang, "MSG"))
                 End If
-                If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(0).Item("PrdID")) = "" Then
+                If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(inti).Item("PrdID")) = "" Then
                     StrLclRet(0) = "0"
                 End If
                 If StrLclRet(0) <> "-1" Then
@@ -76,7 +76,7 @@ Public Class BL_TRANIND
                 End If
                 ' The account lookup uses branch, product and account ID, and an empty result
                 ' means no match.
-                If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(0).Item("BrID"), dsHdrDet.Tables(0).Rows(0).Item("PrdID"), dsHdrDet.Tables(0).Rows(0).Item("AcctID")) = "" Then
+                If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(inti).Item("BrID"), dsHdrDet.Tables(0).Rows(inti).Item("PrdID"), dsHdrDet.Tables(0).Rows(inti).Item("AcctID")) = "" Then
                     StrLclRet(0) = "0"
                 End If
                 If StrLclRet(0) <> "-1" Then

@@ -100,7 +100,7 @@ Public Class ClsBL_FixedDepositForOtherbank
             ' The header rows carry the BrID, PrdID and AcctID columns that the checks below read.
             dsHdrDet = FnBuildHdrXML(strUniqueID, strBsnsXML, strOprBrID)
 
-            For inti = 0 To dsHdrDet.Tables(0).Rows.Count
+            For inti = 0 To dsHdrDet.Tables(0).Rows.Count - 1
 
                 'Chk the Valid Branch/All branches
                 Dim objDAL As New DAL_SAMCommon
@@ -108,7 +108,7 @@ Public Class ClsBL_FixedDepositForOtherbank
 
                 ' Branch access also depends on the menu id, so the same branch can pass for one
                 ' screen and fail for another.
-                BoolResult = objDAL.FnIsValidBrId(strUniqueID, dsHdrDet.Tables(0).Rows(0)("BrID"), strOprBrID, strMnuID)
+                BoolResult = objDAL.FnIsValidBrId(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("BrID"), strOprBrID, strMnuID)
 
                 If BoolResult Then
                 Else
@@ -119,7 +119,7 @@ Public Class ClsBL_FixedDepositForOtherbank
                 End If
 
                 'Check Is valid Product ID
-                If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(0)("PrdID")) = "" Then StrLclRet(0) = "0"
+                If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("PrdID")) = "" Then StrLclRet(0) = "0"
                 If StrLclRet(0) <> "-1" Then
                     IntResult = 0
                     'Append the Validaion error message
@@ -127,7 +127,7 @@ Public Class ClsBL_FixedDepositForOtherbank
                 End If
 
                 'Check Is valid Account No
-                If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(0)("BrID"), dsHdrDet.Tables(0).Rows(0)("PrdID"), dsHdrDet.Tables(0).Rows(0)("AcctID")) = "" Then StrLclRet(0) = "0"
+                If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("BrID"), dsHdrDet.Tables(0).Rows(inti)("PrdID"), dsHdrDet.Tables(0).Rows(inti)("AcctID")) = "" Then StrLclRet(0) = "0"
                 If StrLclRet(0) <> "-1" Then
                     IntResult = 0
                     'Append the Validaion error message

@@ -67,9 +67,9 @@ Public Class ClsBL_PanelLawyer 'Function,validation class
             ' Must run after the request is parsed, because FnBuildHdrXML reads TBLCONTROL from
             ' dsDep.
             dsHdrDet = FnBuildHdrXML(strUniqueID, strBsnsXML, strOprBrID)
-            For inti = 0 To dsHdrDet.Tables(0).Rows.Count
+            For inti = 0 To dsHdrDet.Tables(0).Rows.Count - 1
                 Dim _objDAL As New DAL_SAMCommon
-                Dim blValidBrnch As Boolean = _objDAL.FnIsValidBrId(strUniqueID, CStr(dsHdrDet.Tables(0).Rows(0)("BrID")), strOprBrID, strMnuID)
+                Dim blValidBrnch As Boolean = _objDAL.FnIsValidBrId(strUniqueID, CStr(dsHdrDet.Tables(0).Rows(inti)("BrID")), strOprBrID, strMnuID)
                 If blValidBrnch Then
                 Else
                     IntResult = 0
@@ -77,7 +77,7 @@ Public Class ClsBL_PanelLawyer 'Function,validation class
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V012", "Validation", objTDll.FNReadResource("V012", strLang, "MSG"), "")
                 End If
                 ' An empty product name means the product key was not found.
-                If objBLVldn.Fn_sSelProductName(strUniqueID, CStr(dsHdrDet.Tables(0).Rows(0)("PrdID"))) = "" Then
+                If objBLVldn.Fn_sSelProductName(strUniqueID, CStr(dsHdrDet.Tables(0).Rows(inti)("PrdID"))) = "" Then
                     StrLclRet(0) = "0"
                 End If
 
@@ -88,7 +88,7 @@ Public Class ClsBL_PanelLawyer 'Function,validation class
 
 
                 'start 
-                If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, CStr(dsHdrDet.Tables(0).Rows(0)("BrID")), CStr(dsHdrDet.Tables(0).Rows(0)("PrdID")), CStr(dsHdrDet.Tables(0).Rows(0)("AcctID"))) = "" Then
+                If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, CStr(dsHdrDet.Tables(0).Rows(inti)("BrID")), CStr(dsHdrDet.Tables(0).Rows(inti)("PrdID")), CStr(dsHdrDet.Tables(0).Rows(inti)("AcctID"))) = "" Then
                     StrLclRet(0) = "0"
                 End If
 

@@ -80,13 +80,13 @@ Public Class BL_CCLEXPREG
             'Building Header Table XML
             dsHdrDet = New DataSet
             dsHdrDet = FnBuildHdrXML(strUniqueID, strBsnsXML, strOprBrID)
-            For inti = 0 To dsHdrDet.Tables(0).Rows.Count
+            For inti = 0 To dsHdrDet.Tables(0).Rows.Count - 1
                 ' V012 is appended when the branch check fails, and the result is set to 0.
                 Dim objDAL As New DAL_SAMCommon
 
                 ' The operator's branch and the menu ID are passed along with the record's branch
                 ' to decide whether this user may act on that branch.
-                Dim bolRslt As Boolean = objDAL.FnIsValidBrId(strUniqueID, dsHdrDet.Tables(0).Rows(0)("BrID"), strOprBrID, strMnuID)
+                Dim bolRslt As Boolean = objDAL.FnIsValidBrId(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("BrID"), strOprBrID, strMnuID)
                 If bolRslt = True Then
 
                 Else
@@ -95,14 +95,14 @@ Public Class BL_CCLEXPREG
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V012", "Validation", objTDll.FNReadResource("V012", strLang, "MSG"), "")
                 End If
 
-                If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(0)("PrdID")) = "" Then ' Checking Product is Present or Not
+                If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("PrdID")) = "" Then ' Checking Product is Present or Not
                     StrLclRet(0) = "0"
                 End If
                 If StrLclRet(0) <> "-1" Then
                     IntResult = 0
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V009", "VALIDATION", objTDll.FNReadResource("V009", strLang, "MSG"), "")
                 End If
-                If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(0)("BrID"), dsHdrDet.Tables(0).Rows(0)("PrdID"), dsHdrDet.Tables(0).Rows(0)("AcctID")) = "" Then ' Checking Account is Present or Not
+                If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("BrID"), dsHdrDet.Tables(0).Rows(inti)("PrdID"), dsHdrDet.Tables(0).Rows(inti)("AcctID")) = "" Then ' Checking Account is Present or Not
                     StrLclRet(0) = "0"
                 End If
                 If StrLclRet(0) <> "-1" Then
@@ -430,10 +430,10 @@ Public Class BL_CLEAREGPRO
             'Building Header Table XML
             dsHdrDet = New DataSet
             dsHdrDet = FnBuildHdrXML(strUniqueID, strBsnsXML, strOprBrID)
-            For inti = 0 To dsHdrDet.Tables(0).Rows.Count
+            For inti = 0 To dsHdrDet.Tables(0).Rows.Count - 1
                 Dim objDAL As New DAL_SAMCommon
 
-                Dim bolRslt As Boolean = objDAL.FnIsValidBrId(strUniqueID, dsHdrDet.Tables(0).Rows(0)("BrID"), strOprBrID, strMnuID)
+                Dim bolRslt As Boolean = objDAL.FnIsValidBrId(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("BrID"), strOprBrID, strMnuID)
                 If bolRslt = True Then
 
                 Else
@@ -442,14 +442,14 @@ Public Class BL_CLEAREGPRO
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V012", "Validation", objTDll.FNReadResource("V012", strLang, "MSG"), "")
                 End If
 
-                If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(0)("PrdID")) = "" Then ' Checking Product is Present or Not
+                If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("PrdID")) = "" Then ' Checking Product is Present or Not
                     StrLclRet(0) = "0"
                 End If
                 If StrLclRet(0) <> "-1" Then
                     IntResult = 0
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V009", "VALIDATION", objTDll.FNReadResource("V009", strLang, "MSG"), "")
                 End If
-                If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(0)("BrID"), dsHdrDet.Tables(0).Rows(0)("PrdID"), dsHdrDet.Tables(0).Rows(0)("AcctID")) = "" Then ' Checking Account is Present or Not
+                If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("BrID"), dsHdrDet.Tables(0).Rows(inti)("PrdID"), dsHdrDet.Tables(0).Rows(inti)("AcctID")) = "" Then ' Checking Account is Present or Not
                     StrLclRet(0) = "0"
                 End If
                 If StrLclRet(0) <> "-1" Then
