@@ -54,7 +54,7 @@ Namespace INTACCTS.BL
         StrLclRet(0) = "-1"
         dsDep = New DataSet
         '-- Converts XML string to Dataset and Fetches value from XML 
-        objXMLMsg.FuncGetXMLString((strXML), (ColnEntVar), (dsDep), (StrErrMsg), (XMLSchema))
+        objXMLMsg.FuncGetXMLString(strXML, ColnEntVar, dsDep, StrErrMsg, XMLSchema)
         '-- Write Business Validations to be done
         strMnuID = objBSyGen.FnRtnEntColValue(ColnEntVar, "evMnuId")
         ' BOXML is read from the first row of TBLCONTROL. A missing table or empty row set throws,
@@ -112,7 +112,7 @@ Namespace INTACCTS.BL
       Dim StrRet(2) As String
       Dim StrLclRet(2) As String
       Try
-        objXMLMsg.FuncGetXMLString((strxml), (ColnEntVar), (MainDs), (StrErrMsg), (ScrXmlSchema))
+        objXMLMsg.FuncGetXMLString(strxml, ColnEntVar, MainDs, StrErrMsg, ScrXmlSchema)
         strmenuid = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evMnuId")
         struserid = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrId")
         strlogdt = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evLogDt")
@@ -146,7 +146,7 @@ Namespace INTACCTS.BL
       Dim strvalues As String
       Try
 
-        objXMLMsg.FuncGetXMLString((strxml), (ColnEntVar), (MainDs), (StrErrMsg), (ScrXmlSchema))
+        objXMLMsg.FuncGetXMLString(strxml, ColnEntVar, MainDs, StrErrMsg, ScrXmlSchema)
         strmenuid = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evMnuId")
         struserid = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrId")
         strlogdt = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evLogDt")
@@ -175,7 +175,7 @@ Namespace INTACCTS.BL
         StrLclRet(0) = "-1"
         dsDep = New DataSet
         '-- Converts XML string to Dataset and Fetches value from XML 
-        objXMLMsg.FuncGetXMLString((strxml), (ColnEntVar), (dsDep), (StrErrMsg), (XMLSchema))
+        objXMLMsg.FuncGetXMLString(strxml, ColnEntVar, dsDep, StrErrMsg, XMLSchema)
         strMnuID = objBSyGen.FnRtnEntColValue(ColnEntVar, "evMnuId")
         strBusnDt = objBSyGen.FnRtnEntColValue(ColnEntVar, "evBusnsDt")
 

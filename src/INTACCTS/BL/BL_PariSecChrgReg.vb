@@ -48,7 +48,7 @@ Namespace INTACCTS.BL
         StrLclRet(0) = "-1"
         dsDep = New DataSet
         '-- Converts XML string to Dataset and Fetches value from XML 
-        objXMLMsg.FuncGetXMLString((strXML), (ColnEntVar), (dsDep), (StrErrMsg), (XMLSchema))
+        objXMLMsg.FuncGetXMLString(strXML, ColnEntVar, dsDep, StrErrMsg, XMLSchema)
         '-- Write Business Validations to be done
         strMnuID = objBSyGen.FnRtnEntColValue(ColnEntVar, "evMnuId")
         strBsnsXML = dsDep.Tables("TBLCONTROL").Rows(0).Item("BOXML")
@@ -96,7 +96,7 @@ Namespace INTACCTS.BL
         StrLclRet(0) = "-1"
         dsDep = New DataSet
         '-- Converts XML string to Dataset and Fetches value from XML 
-        objXMLMsg.FuncGetXMLString((strxml), (ColnEntVar), (dsDep), (StrErrMsg), (XMLSchema))
+        objXMLMsg.FuncGetXMLString(strxml, ColnEntVar, dsDep, StrErrMsg, XMLSchema)
         strMnuID = objBSyGen.FnRtnEntColValue(ColnEntVar, "evMnuId")
         strBusnDt = objBSyGen.FnRtnEntColValue(ColnEntVar, "evBusnsDt")
 
