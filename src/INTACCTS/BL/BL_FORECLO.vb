@@ -261,12 +261,13 @@ Public Class BL_FORECLO
         End Try
     End Function
 
+    Dim strXMLCaption As String
     Public Property ScrXmlCaption() As String
         Get
-            ScrXmlCaption = ScrXmlCaption
+            ScrXmlCaption = strXMLCaption
         End Get
         Set(ByVal Value As String)
-            ScrXmlCaption = Value
+            strXMLCaption = Value
 
         End Set
     End Property
