@@ -43,13 +43,13 @@ Public Class BL_HOOpeningEntry
             For inti = 0 To dsHdrDet.Tables(0).Rows.Count - 1
                 ' An empty branch name means the branch ID does not exist. This message is
                 ' appended under the PROCESS category.
-                If objBLVldn.Fn_SAM_sSelBrName(strUniqueID, dsHdrDet.Tables(0).Rows(0).Item("BrID")) = "" Then StrLclRet(0) = "0"
+                If objBLVldn.Fn_SAM_sSelBrName(strUniqueID, dsHdrDet.Tables(0).Rows(inti).Item("BrID")) = "" Then StrLclRet(0) = "0"
                 If StrLclRet(0) <> "-1" Then
                     IntResult = 0
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V012", "PROCESS", objTDll.FNReadResource("V012", strLang, "MSG"), "")
                 End If
                 If IntResult <> 0 Then
-                    If objBLVldn.Fn_SAM_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(0).Item("PrdID")) = "" Then StrLclRet(0) = "0"
+                    If objBLVldn.Fn_SAM_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(inti).Item("PrdID")) = "" Then StrLclRet(0) = "0"
                     If StrLclRet(0) <> "-1" Then
                         IntResult = 0
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V009", "VALIDATION", objTDll.FNReadResource("V009", strLang, "MSG"), "")
@@ -57,7 +57,7 @@ Public Class BL_HOOpeningEntry
                 End If
                 If IntResult <> 0 Then
                     ' The account must exist under this branch and product.
-                    If objBLVldn.Fn_SAM_sSelAcctID(strUniqueID, dsHdrDet.Tables(0).Rows(0).Item("BrID"), dsHdrDet.Tables(0).Rows(0).Item("PrdID"), dsHdrDet.Tables(0).Rows(0).Item("AcctID")) = "" Then StrLclRet(0) = "0"
+                    If objBLVldn.Fn_SAM_sSelAcctID(strUniqueID, dsHdrDet.Tables(0).Rows(inti).Item("BrID"), dsHdrDet.Tables(0).Rows(inti).Item("PrdID"), dsHdrDet.Tables(0).Rows(inti).Item("AcctID")) = "" Then StrLclRet(0) = "0"
                     If StrLclRet(0) <> "-1" Then
                         IntResult = 0
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V015", "VALIDATION", objTDll.FNReadResource("V015", strLang, "MSG"), "")

@@ -48,7 +48,7 @@ Namespace BL_Loans
         StrLclRet(0) = "-1"
         dsDep = New DataSet
         '-- Converts XML string to Dataset and Fetches value from XML 
-        objXMLMsg.FuncGetXMLString((strXML), (ColnEntVar), (dsDep), (StrErrMsg), (XMLSchema))
+        objXMLMsg.FuncGetXMLString(strXML, ColnEntVar, dsDep, StrErrMsg, XMLSchema)
         '-- Write Business Validations to be done
         strBsnsXML = dsDep.Tables("TBLCONTROL").Rows(0).Item("BOXML")
         ' - To Get Header Grid Details
@@ -59,7 +59,7 @@ Namespace BL_Loans
 
           ' Here the branch only has to exist by name. Operating-branch and menu rights are not
           ' checked.
-          If (objBLVldn.Fn_SAM_sSelBrName(strUniqueID, dsHdrDet.Tables(0).Rows(0).Item("BrID")) = "") Then
+          If (objBLVldn.Fn_SAM_sSelBrName(strUniqueID, dsHdrDet.Tables(0).Rows(inti).Item("BrID")) = "") Then
             StrLclRet(0) = "0"
           End If
           If Not (StrLclRet(0) = "-1") Then
@@ -72,7 +72,7 @@ Namespace BL_Loans
           If IntResult <> 0 Then
 
 
-            If (objBLVldn.Fn_SAM_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(0).Item("PrdID")) = "") Then
+            If (objBLVldn.Fn_SAM_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(inti).Item("PrdID")) = "") Then
               StrLclRet(0) = "0"
             End If
             If Not (StrLclRet(0) = "-1") Then
@@ -84,7 +84,7 @@ Namespace BL_Loans
           If IntResult <> 0 Then
 
 
-            If (objBLVldn.Fn_SAM_sSelAcctID(strUniqueID, dsHdrDet.Tables(0).Rows(0).Item("BrID"), dsHdrDet.Tables(0).Rows(0).Item("PrdID"), dsHdrDet.Tables(0).Rows(0).Item("AcctID")) = "") Then
+            If (objBLVldn.Fn_SAM_sSelAcctID(strUniqueID, dsHdrDet.Tables(0).Rows(inti).Item("BrID"), dsHdrDet.Tables(0).Rows(inti).Item("PrdID"), dsHdrDet.Tables(0).Rows(inti).Item("AcctID")) = "") Then
               StrLclRet(0) = "0"
             End If
             If Not (StrLclRet(0) = "-1") Then
@@ -113,7 +113,7 @@ Namespace BL_Loans
         StrLclRet(0) = "-1"
         dsDep = New DataSet
         '-- Converts XML string to Dataset and Fetches value from XML 
-        objXMLMsg.FuncGetXMLString((strxml), (ColnEntVar), (dsDep), (StrErrMsg), (XMLSchema))
+        objXMLMsg.FuncGetXMLString(strxml, ColnEntVar, dsDep, StrErrMsg, XMLSchema)
         If (StrLclRet(0) = "0") Then IntResult = 0
         StrRet(0) = IntResult
         StrRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsDep, StrErrMsg)
