@@ -143,8 +143,8 @@ Public Class BLINTAcctBnkGuarReg
                     StrFldNm = "AcctID"
                     strAcctID = ds.Tables("INT_tBnkGuarntReg").Rows(0)("AcctID")
                     strPrdID = ds.Tables("INT_tBnkGuarntReg").Rows(0)("PrdID")
-                    strLclRet = objDAL.FnCheckAcctID(strUnqID, strPrdID, strAcctID)
-                    If strLclRet(0) = "0" Then
+                    If objDAL.FnCheckAcctID(strUnqID, strPrdID, strAcctID)(0) = "0" Then
+                        strLclRet(0) = "0"
                         StrMsgParam = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(_ScrXmlCaption, StrtblNm, StrFldNm)
                         strerrmsg1 = objTDll.FNReadResource("V002", strlang, "MSG")
                         strret1 = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrMsgParam, strerrmsg1)
