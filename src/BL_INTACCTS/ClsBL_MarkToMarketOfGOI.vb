@@ -118,8 +118,8 @@ Public Class ClsBL_MarkToMarketOfGOI
             ReDim strRetVal(2)
             objxml.FuncGetXMLString(strxml, eleval, dsxml, strerrmsg, _ScrXmlSchema)
             strcksum = CType(dsxml.Tables("TBLCONTROL").Rows(0)("CheckSum"), String)
-            If strRetVal(1) <> "" Then
-                dstmp = ObjTTdll.FnXMLToDS(strRetVal(1), "")
+            If strcksum <> "" Then
+                dstmp = ObjTTdll.FnXMLToDS(strcksum, "")
                 If AllowOverride = False Then
                     If dstmp.Tables.Count > 0 Then
                         If dstmp.Tables(0).Rows.Count > 0 Then
