@@ -214,6 +214,9 @@ Public Class BL_TDS_VendorMaster
             ' properties here later does not update the DAL's values.
             objDAL.ScrXmlCaption = _ScrXmlCaption
             objDAL.ScrXmlSchema = _ScrXmlSchema
+            strResult = objDAL.Fn_schkModInstrType(struniqueid, dsxml.Tables(0).Rows(0)("Code"))
+            If strResult(0) = "0" Then strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V017", "VALIDATION", objttdev.FNReadResource("V017", strlang, "MSG"), "")
+            strResult(1) = objxml.FuncSetXMLString(colParam, dsxml, strerrmsg)
             Return strResult
 
         Catch
