@@ -13,10 +13,11 @@ Namespace FRW.TTXMLMessage
         ''' <summary>
         ''' ENTVAR's children become the session values; every other child of the root is a row of
         ''' the table of its name. ds is emptied and filled in place (a Nothing ds gets a new one).
-        ''' A non-empty schema (XSD) is read into the DataSet before the data.
+        ''' A non-empty schema (XSD) is read into the DataSet before the data. strErrMsg starts afresh.
         ''' </summary>
         Public Sub FuncGetXMLString(ByVal strXML As String, ByRef ColnEntVar() As Collection, ByRef ds As DataSet, ByRef strErrMsg As String, Optional ByVal strSchema As String = "")
             Dim root As XElement = FnFillDataSet(strXML, ds, strSchema)
+            strErrMsg = ""
             Dim lst As New List(Of Collection)
             For Each ev As XElement In root.Elements(ENTVAR).Elements()
                 Dim col As New Collection
@@ -32,6 +33,7 @@ Namespace FRW.TTXMLMessage
         ''' </summary>
         Public Sub FuncGetXMLString(ByVal strXML As String, ByRef dsEnv As DataSet, ByRef ds As DataSet, ByRef strErrMsg As String, Optional ByVal strSchema As String = "")
             Dim root As XElement = FnFillDataSet(strXML, ds, strSchema)
+            strErrMsg = ""
             dsEnv = New DataSet
             Dim tbl As DataTable = dsEnv.Tables.Add(ENTVAR)
             Dim row As DataRow = tbl.NewRow()

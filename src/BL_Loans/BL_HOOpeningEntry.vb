@@ -25,7 +25,7 @@ Public Class BL_HOOpeningEntry
     End Property
     ''' <summary>
     ''' The checks run in a chain. The product is checked only if the branch passed, and the account
-    ''' only if the product passed. The first failure is therefore the only message returned.
+    ''' only if the product passed, and the loop ends at the first failure, the only message returned.
     ''' </summary>
     Public Function FnKeyFieldValdtion(ByVal strUniqueID As String, ByVal strXML As String, ByVal strOprBrID As String) As String()
         Try
@@ -63,6 +63,7 @@ Public Class BL_HOOpeningEntry
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V015", "VALIDATION", objTDll.FNReadResource("V015", strLang, "MSG"), "")
                     End If
                 End If
+                If IntResult = 0 Then Exit For
             Next
             ' The status is written as explicit text instead of converting the Integer.
             If IntResult = 0 Then StrRet(0) = "0" Else StrRet(0) = "-1"

@@ -92,6 +92,7 @@ Namespace BL_Loans
               StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V015", "VALIDATION", objTDll.FNReadResource("V015", strLang, "MSG"), "")
             End If
           End If
+          If IntResult = 0 Then Exit For
 
         Next
         ' Any code other than 0 is reported as "-1".

@@ -67,4 +67,13 @@ Public Class AcctMasterTests
     Public Sub RecordValidationChecksHeadOpeningDateAndNewAccount(cls As String, acct As String, gl As String, opened As String, oprtn As String, expected As String)
         Assert.Equal(expected, Run(cls, "FnRecordValidation", Screen({Record("001", "P01", acct, gl, opened)}, "M01", oprtn)))
     End Sub
+
+    ' One screen object, called again after a refusal: the reply holds only the new call's messages.
+    <Fact>
+    Public Sub ReusedScreenObjectRepliesWithItsOwnMessagesOnly()
+        Dim bl As New BL_MedicalAid With {.ScrXmlSchema = "", .ScrXmlCaption = Captions}
+        Assert.Equal("V012", Codes(bl.FnKeyvaldtn(Screen({Record("002", "P01", "0000002", "GL100", "01/01/2026")}, "M02", "M"))(1)))
+        Dim r = bl.FnRecordValidation(Screen({Record("001", "P01", "0000001", "GL100", "01/01/2026")}, "M01", "N"))
+        Assert.Equal("-1|", r(0) & "|" & Codes(r(1)))
+    End Sub
 End Class

@@ -11,7 +11,7 @@ Imports Xunit
 Public Class OtherScreensTests
     Inherits TestDb
 
-    Private Const Captions As String = "<CAPTIONS><SAM_tInstrType><Code>Instrument Code</Code></SAM_tInstrType>" &
+    Private Const Captions As String = "<CAPTIONS><INT_tAcctMst><AcctID>Account Number</AcctID></INT_tAcctMst><SAM_tInstrType><Code>Instrument Code</Code></SAM_tInstrType>" &
         "<INT_tBnkGuarntReg><AcctID>Guarantee No</AcctID><CusID>Customer</CusID></INT_tBnkGuarntReg></CAPTIONS>"
 
     Private Shared Sub AssertResult(ByVal ok As String, ByVal codes As String, ByVal r As String())
@@ -68,18 +68,20 @@ Public Class OtherScreensTests
         Assert.Equal(Date.Today.AddDays(20).AddMonths(1).AddYears(2), New clsBL_LoanOfSecurity With {.ScrXmlSchema = ""}.FnExpirydtn(ds))
     End Sub
 
-    ' The second header row is the bad one; the reply carries the session values.
+    ' The varied header row second, then first: each row is checked, the first failure is the only
+    ' message, and the reply carries the session values.
     <Theory>
     <InlineData("002", "P01", "0000002", "-1", "")>
     <InlineData("999", "P01", "0000001", "0", "V012")>
     <InlineData("001", "P99", "0000001", "0", "V009")>
     <InlineData("001", "P01", "9999999", "0", "V015")>
     Public Sub LoanHeaderRowsAreEachChecked(ByVal br As String, ByVal prd As String, ByVal acct As String, ByVal ok As String, ByVal codes As String)
-        Dim xml = Screen({Control({"001", "P01", "0000001"}, {br, prd, acct})})
-        For Each bl As Object In {New BL_HOOpeningEntry With {.ScrXmlSchema = ""}, New BL_PartialClosure With {.ScrXmlSchema = ""}}
-            Dim r As String() = bl.FnKeyFieldValdtion("u", xml, "001")
-            AssertResult(ok, codes, r)
-            Assert.Equal("M01", XElement.Parse(r(1)).Element("ENTVAR").Element("evMnuId").Value)
+        For Each xml As String In {Screen({Control({"001", "P01", "0000001"}, {br, prd, acct})}), Screen({Control({br, prd, acct}, {"001", "P01", "0000001"})})}
+            For Each bl As Object In {New BL_HOOpeningEntry With {.ScrXmlSchema = ""}, New BL_PartialClosure With {.ScrXmlSchema = ""}}
+                Dim r As String() = bl.FnKeyFieldValdtion("u", xml, "001")
+                AssertResult(ok, codes, r)
+                Assert.Equal("M01", XElement.Parse(r(1)).Element("ENTVAR").Element("evMnuId").Value)
+            Next
         Next
     End Sub
 
@@ -140,7 +142,9 @@ Public Class OtherScreensTests
     <InlineData("001", "P01", "9999999", "M01", "0", "V025")>
     Public Sub ChangeAccountStatusKeyFields(ByVal br As String, ByVal prd As String, ByVal acct As String, ByVal mnu As String, ByVal ok As String, ByVal codes As String)
         Dim bl As New BL_ChngAcctStatus With {.ScrXmlSchema = "", .ScrXmlCaption = Captions}
-        AssertResult(ok, codes, bl.FnKeyFiledValdtion(Screen({<INT_tAcctMst><BrID><%= br %></BrID><PrdID><%= prd %></PrdID><AcctID><%= acct %></AcctID></INT_tAcctMst>}, mnu), "u"))
+        Dim r = bl.FnKeyFiledValdtion(Screen({<INT_tAcctMst><BrID><%= br %></BrID><PrdID><%= prd %></PrdID><AcctID><%= acct %></AcctID></INT_tAcctMst>}, mnu), "u")
+        AssertResult(ok, codes, r)
+        If codes.EndsWith("V025") Then Assert.Contains("Account Number is not valid", r(1))
     End Sub
 
     <Theory>

@@ -359,7 +359,7 @@ Public Class BL_ChngAcctStatus
             Dim StrInputCaption, StrMstCaption, StrValsTocaption, StrLclTblNm As String
             If StrLclRet(0) = "0" Then
                 StrInputCaption = "AcctID"
-                StrMstCaption = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(XMLSchema, StrLclTblNm, StrInputCaption)
+                StrMstCaption = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnReadCaption(XMLCaption, StrLclTblNm, StrInputCaption)
                 StrValsTocaption = objTTDepr.FNReadResource("V025", strLang, "MSG")
                 ' The V025 text combines the screen caption for AcctID with the V025 resource
                 ' message.
