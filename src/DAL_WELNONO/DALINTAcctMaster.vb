@@ -3,13 +3,13 @@ Namespace DAL_WELNONO
     ''' Look-ups of the internal account master screens.
     ''' </summary>
     Public Class DALINTAcctMaster
-        Private ReadOnly objDB As New clsWELNONO
+        Inherits clsDALBusnValidation
 
         ''' <summary>
         ''' The product's name, "" when the product is unknown.
         ''' </summary>
         Public Function FnChkProductID(ByVal strUniqueID As String, ByVal strPrdID As String) As String
-            Return objDB.FnExecScalar("SELECT PrdName FROM SAM_tPrdMst WHERE PrdID = @p0", strPrdID)
+            Return Fn_SAM_sSelProductName(strUniqueID, strPrdID)
         End Function
 
         ''' <summary>
