@@ -134,10 +134,9 @@ Public Class OtherScreensTests
         If codes.EndsWith("V002") Then Assert.Contains(If(job = "Rec", "Customer", "Guarantee No") & " does not exist", r(1))
     End Sub
 
-    ' Slot 0 is set by the product and account checks only (GAPS.md), so a lone V012 keeps "-1".
     <Theory>
     <InlineData("002", "P01", "0000002", "M01", "-1", "")>
-    <InlineData("002", "P01", "0000002", "M02", "-1", "V012")>
+    <InlineData("002", "P01", "0000002", "M02", "0", "V012")>
     <InlineData("001", "P99", "0000001", "M01", "0", "V009,V025")>
     <InlineData("001", "P01", "9999999", "M01", "0", "V025")>
     Public Sub ChangeAccountStatusKeyFields(ByVal br As String, ByVal prd As String, ByVal acct As String, ByVal mnu As String, ByVal ok As String, ByVal codes As String)

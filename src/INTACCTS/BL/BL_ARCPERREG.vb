@@ -90,6 +90,7 @@ Public Class BL_ARCPERREG
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V012", "Validation", objTDll.FNReadResource("V012", strLang, "MSG"), "")
                 End If
 
+                StrLclRet(0) = "-1"
                 'Check whether Product is exists in Mb_ApplicationProduct table
                 If objBLVldn.Fn_sSelProductName(strUniqueID, CStr(dsHdrDet.Tables(0).Rows(inti)("PrdID"))) = "" Then
                     ' An empty product name means the product lookup found nothing.

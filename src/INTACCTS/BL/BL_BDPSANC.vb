@@ -31,7 +31,8 @@ Namespace INTACCTS.BL
         Private StrRet(2) As String
 
         ''' <summary>
-        ''' Slot 0 is the running check flag: "-1" while checks pass and "0" once one fails.
+        ''' Slot 0 is the check flag: "-1" while checks pass and "0" once one fails; it is set back
+        ''' to "-1" before each header row's product check.
         ''' </summary>
         Private StrLclRet(2) As String
 
@@ -125,6 +126,7 @@ Namespace INTACCTS.BL
 
 
                     End If
+                    StrLclRet(0) = "-1"
                     ' An empty product name means the product was not found.
                     If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(inti).Item("PrdID")) = "" Then
                         StrLclRet(0) = "0"

@@ -105,6 +105,7 @@ Namespace INTACCTS.BL
 
 
                     End If
+                    StrLclRet(0) = "-1"
                     If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(inti).Item("PrdID")) = "" Then
                         StrLclRet(0) = "0"
 

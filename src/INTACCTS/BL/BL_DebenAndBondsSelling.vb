@@ -87,6 +87,7 @@ Public Class BL_DebenAndBondsSelling
 
 
 
+                StrLclRet(0) = "-1"
                 ''To check the Product is valid or Not
                 If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("PrdID")) = "" Then
                     ' An empty product name is taken as an unknown product.

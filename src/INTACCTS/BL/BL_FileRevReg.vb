@@ -115,6 +115,7 @@ Public Class BL_FileRevReg
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V012", "Validation", objTDll.FNReadResource("V012", strLang, "MSG"), "")
                 End If
 
+                StrLclRet(0) = "-1"
                 'Check Is valid Product ID
                 If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("PrdID")) = "" Then StrLclRet(0) = "0"
                 If StrLclRet(0) <> "-1" Then

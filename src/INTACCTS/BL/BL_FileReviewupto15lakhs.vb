@@ -75,6 +75,7 @@ Public Class BL_FileReviewupto15lakhs
                 End If
 
 
+                StrLclRet(0) = "-1"
                 ' An empty product name means the product is not known.
                 If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("PrdID")) = "" Then
                     StrLclRet(0) = "0"

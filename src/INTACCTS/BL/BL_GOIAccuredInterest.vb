@@ -49,6 +49,7 @@ Public Class BL_GOIAccuredInterest
                     IntResult = 0 : StrLclRet(0) = "0"
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V012", "Validation", objTDll.FNReadResource("V012", strLang, "MSG"), "")
                 End If
+                StrLclRet(0) = "-1"
                 If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(inti).Item("PrdID")) = "" Then StrLclRet(0) = "0"
                 If StrLclRet(0) <> "-1" Then
                     IntResult = 0

@@ -64,6 +64,7 @@ Public Class BL_GriReg
                     IntResult = 0 : StrLclRet(0) = "0"
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V012", "Validation", objTDll.FNReadResource("V012", strLang, "MSG"), "")
                 End If
+                StrLclRet(0) = "-1"
                 ' An empty product name means the product ID was not found.
                 If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(inti).Item("PrdID")) = "" Then StrLclRet(0) = "0"
                 If StrLclRet(0) <> "-1" Then

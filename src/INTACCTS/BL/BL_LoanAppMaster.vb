@@ -75,6 +75,7 @@ Public Class BL_LoanAppMaster
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V012", "Validation", objTDll.FNReadResource("V012", strLang, "MSG"), "")
                 End If
 
+                StrLclRet(0) = "-1"
                 ' An empty product name counts as a product that does not exist.
                 If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(inti).Item("PrdID")) = "" Then
                     StrLclRet(0) = "0"

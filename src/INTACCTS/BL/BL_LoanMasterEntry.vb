@@ -65,6 +65,7 @@ Namespace INTACCTS.BL
                         ' reported together in one message XML.
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V012", "Validation", objTDll.FNReadResource("V012", strLang, "MSG"), "")
                     End If
+                    StrLclRet(0) = "-1"
                     If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("PrdID")) = "" Then
                         StrLclRet(0) = "0"
                     End If

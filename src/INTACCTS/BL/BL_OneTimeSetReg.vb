@@ -75,6 +75,7 @@ Namespace INTACCTS.BL
             StrLclRet(0) = "0"
             StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V012", "Validation", objTDll.FNReadResource("V012", strLang, "MSG"), "")
           End If
+          StrLclRet(0) = "-1"
           ' An empty product name means the product was not found, which adds V009.
           If (objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(inti).Item("PrdID")) = "") Then
             StrLclRet(0) = "0"

@@ -62,6 +62,7 @@ Public Class BL_PENWAIREG
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V012", "Validation", objTDll.FNReadResource("V012", strLang, "MSG"))
                 End If
 
+                StrLclRet(0) = "-1"
                 ' An empty product name means the header product was not found.
                 If objBLVldn.Fn_sSelProductName(strUniqueID, CStr(dsHdrDet.Tables(0).Rows(inti)("PrdID"))) = "" Then StrLclRet(0) = "0"
                 If StrLclRet(0) <> "-1" Then IntResult = 0 : StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V009", "VALIDATION", objTDll.FNReadResource("V009", strLang, "MSG"))

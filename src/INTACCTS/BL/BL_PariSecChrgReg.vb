@@ -66,6 +66,7 @@ Namespace INTACCTS.BL
             StrLclRet(0) = "0"
             StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V012", "Validation", objTDll.FNReadResource("V012", strLang, "MSG"), "")
           End If
+          StrLclRet(0) = "-1"
           ' An empty product name counts as a missing product and adds V009. An empty account
           ' lookup below adds V015.
           If (objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(inti).Item("PrdID")) = "") Then

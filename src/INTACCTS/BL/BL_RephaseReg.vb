@@ -112,6 +112,7 @@ Namespace INTACCTS.BL
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V012", "Validation", objTDll.FNReadResource("V012", strLang, "MSG"))
                     End If
 
+                    StrLclRet(0) = "-1"
                     'Product validation
                     If objBLVldn.Fn_sSelProductName(strUniqueID, CType(dsHdrDet.Tables(0).Rows(inti)("PrdID"), String)) = "" Then
                         ' An empty product name means the product is unknown, which leads to the

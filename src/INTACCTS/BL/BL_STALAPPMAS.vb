@@ -79,6 +79,7 @@ Public Class BL_STALAPPMAS
                 End If
 
 
+                StrLclRet(0) = "-1"
                 'this validation function  checks if the ProductName is in the ProductMst else disply this message.
                 If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("PrdID")) = "" Then
                     StrLclRet(0) = "0"

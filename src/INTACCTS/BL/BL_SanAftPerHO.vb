@@ -109,6 +109,7 @@ Public Class BL_SanAftPerHO
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V012", "Validation", objTDll.FNReadResource("V012", strLang, "MSG"))
                 End If
 
+                StrLclRet(0) = "-1"
                 'Product validation
                 If objBLVldn.Fn_sSelProductName(strUniqueID, CType(dsHdrDet.Tables(0).Rows(inti)("PrdID"), String)) = "" Then
                     ' An empty product name means the product is unknown, which leads to the V009

@@ -54,8 +54,8 @@ Public Class ClsBL_PanelValuers 'Function,validation class
     Public Function FnKeyFieldValdtion(ByVal strUniqueID As String, ByVal strXML As String, ByVal strOprBrID As String) As String()
         Try
             IntResult = -1
-            ' The flag only moves from "-1" to "0" in this method. The V009 and V015 tests read
-            ' it, so they also see failures recorded by earlier checks.
+            ' The flag is set back to "-1" before each header row's product check, so the V009
+            ' and V015 tests see only that row's product and account checks.
             StrLclRet(0) = "-1"
             dsDep = New DataSet
             objXMLMsg.FuncGetXMLString(strXML, ColnEntVar, dsDep, StrErrMsg, XMLSchema)
@@ -76,6 +76,7 @@ Public Class ClsBL_PanelValuers 'Function,validation class
                     StrLclRet(0) = "0"
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V012", "Validation", objTDll.FNReadResource("V012", strLang, "MSG"), "")
                 End If
+                StrLclRet(0) = "-1"
                 ' An empty product name means the product key was not found.
                 If objBLVldn.Fn_sSelProductName(strUniqueID, CStr(dsHdrDet.Tables(0).Rows(inti)("PrdID"))) = "" Then
                     StrLclRet(0) = "0"

@@ -65,8 +65,8 @@ Public Class BL_CCLEXPREG
     Public Function FnKeyFieldValdtion(ByVal strUniqueID As String, ByVal strXML As String, ByVal strOprBrID As String) As String()
         Try
             IntResult = -1
-            ' StrLclRet(0) is a failure flag that no later step in this call sets back to "-1", so
-            ' each "<> -1" test below also sees failures from the checks before it.
+            ' StrLclRet(0) is a failure flag, set back to "-1" before each header row's product
+            ' check, so the V009 and V015 tests below see only that row's product and account.
             StrLclRet(0) = "-1"
             'Retriving values from the XML to Collection and DS
             dsDep = New DataSet
@@ -95,6 +95,7 @@ Public Class BL_CCLEXPREG
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V012", "Validation", objTDll.FNReadResource("V012", strLang, "MSG"), "")
                 End If
 
+                StrLclRet(0) = "-1"
                 If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("PrdID")) = "" Then ' Checking Product is Present or Not
                     StrLclRet(0) = "0"
                 End If
@@ -309,8 +310,8 @@ Public Class BL_ChngAcctStatus
 
     ''' <summary>
     ''' Key-field check before an account status change: branch access (V012), product existence
-    ''' (V009) and the account number (V025). Slot 0 of the result becomes "0" when the product or
-    ''' account check fails; slot 1 is the reply XML.
+    ''' (V009) and the account number (V025). Slot 0 of the result becomes "0" when any of them
+    ''' fails; slot 1 is the reply XML.
     ''' </summary>
     Public Function FnKeyFiledValdtion(ByVal strxml As String, ByVal strUnqID As String) As String()
         Try
@@ -337,7 +338,7 @@ Public Class BL_ChngAcctStatus
             If bolRslt = True Then
 
             Else
-                StrLclRet(0) = "0"
+                StrRet(0) = "0"
                 StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V012", "Validation", objTTDepr.FNReadResource("V012", strLang, "MSG"), "")
             End If
 
@@ -442,6 +443,7 @@ Public Class BL_CLEAREGPRO
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V012", "Validation", objTDll.FNReadResource("V012", strLang, "MSG"), "")
                 End If
 
+                StrLclRet(0) = "-1"
                 If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("PrdID")) = "" Then ' Checking Product is Present or Not
                     StrLclRet(0) = "0"
                 End If

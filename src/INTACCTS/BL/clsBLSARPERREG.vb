@@ -76,11 +76,12 @@ Public Class BL_SARPERREG
                     ' menu.
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V012", "Validation", objTDll.FNReadResource("V012", strLang, "MSG"), "")
                 End If
+                StrLclRet(0) = "-1"
                 If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("PrdID")) = "" Then
                     StrLclRet(0) = "0"
                 End If
-                ' StrLclRet(0) is never set back to "-1" inside the loop. Once any earlier check
-                ' in this call has failed, this message is appended too.
+                ' StrLclRet(0) was set back to "-1" above, so a failed branch check or an earlier
+                ' row does not add this message.
                 If StrLclRet(0) <> "-1" Then
                     IntResult = 0
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V009", "VALIDATION", objTDll.FNReadResource("V009", strLang, "MSG"), "")
@@ -299,11 +300,12 @@ Public Class BL_SLPLRegister
                     StrLclRet(0) = "0"
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V012", "Validation", objTDll.FNReadResource("V012", strLang, "MSG"), "")
                 End If
+                StrLclRet(0) = "-1"
                 If objBLVldn.Fn_sSelProductName(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("PrdID")) = "" Then
                     StrLclRet(0) = "0"
                 End If
-                ' StrLclRet(0) is never set back to "-1" inside the loop. Once any earlier check
-                ' in this call has failed, this message is appended too.
+                ' StrLclRet(0) was set back to "-1" above, so a failed branch check or an earlier
+                ' row does not add this message.
                 If StrLclRet(0) <> "-1" Then
                     IntResult = 0
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V009", "VALIDATION", objTDll.FNReadResource("V009", strLang, "MSG"), "")
