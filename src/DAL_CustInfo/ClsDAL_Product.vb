@@ -14,7 +14,7 @@ Namespace DAL_CustInfo
         Public Function FuncCUS_sIsAMCForProductExists(ByVal strUniqueID As String, ByVal strProductCode As String, ByVal strStartDate As String, ByVal strEndDate As String) As String()
             Dim found As String = objDB.FnExecScalar("SELECT 1 FROM CUS_tAMCForProduct WHERE ProductCode = @p0 AND AMCStartDate <= @p2 AND AMCEndDate >= @p1",
                 strProductCode, FnIsoDate(strStartDate), FnIsoDate(strEndDate))
-            Return New String(2) {If(found = "", "0", "-1"), Nothing, Nothing}
+            Return DAL_WELNONO.clsWELNONO.FnStatus(found <> "")
         End Function
 
         Private Shared Function FnIsoDate(ByVal strDate As String) As String

@@ -26,18 +26,14 @@ Namespace DAL_INTACCTS
         ''' Slot 0 "0" when the code already exists, "-1" when it may be inserted.
         ''' </summary>
         Public Function Fn_schkInsInstrType(ByVal strUniqueID As String, ByVal strCode As String) As String()
-            Return FnStatus(objDB.FnExecScalar("SELECT 1 FROM SAM_tInstrType WHERE Code = @p0", strCode) = "")
+            Return DAL_WELNONO.clsWELNONO.FnStatus(objDB.FnExecScalar("SELECT 1 FROM SAM_tInstrType WHERE Code = @p0", strCode) = "")
         End Function
 
         ''' <summary>
         ''' Slot 0 "0" when vendors use the code, "-1" when none does.
         ''' </summary>
         Public Function Fn_schkModInstrType(ByVal strUniqueID As String, ByVal strCode As String) As String()
-            Return FnStatus(objDB.FnExecScalar("SELECT 1 FROM TDS_tVendorMst WHERE InstrType = @p0", strCode) = "")
-        End Function
-
-        Private Shared Function FnStatus(ByVal bPass As Boolean) As String()
-            Return New String(2) {If(bPass, "-1", "0"), Nothing, Nothing}
+            Return DAL_WELNONO.clsWELNONO.FnStatus(objDB.FnExecScalar("SELECT 1 FROM TDS_tVendorMst WHERE InstrType = @p0", strCode) = "")
         End Function
     End Class
 End Namespace

@@ -10,9 +10,7 @@ Namespace DAL_WELNONO
         ''' INT_tAcctMst, "0" when it is not.
         ''' </summary>
         Public Function FuncCheckAcctID(ByVal strUniqueID As String, ByVal colParam As Collection) As String()
-            Dim strRet(2) As String
-            strRet(0) = If(Fn_SAM_sSelAcctID(strUniqueID, colParam(1), colParam(2), colParam(3)) = "", "0", "-1")
-            Return strRet
+            Return clsWELNONO.FnStatus(Fn_SAM_sSelAcctID(strUniqueID, colParam(1), colParam(2), colParam(3)) <> "")
         End Function
 
         Public Function Fn_SAM_sSelBrName(ByVal strUniqueID As String, ByVal strBrID As String) As String

@@ -43,6 +43,13 @@ Namespace DAL_WELNONO
         End Function
 
         ''' <summary>
+        ''' A check's result array: slot 0 "-1" when it passes, "0" when it fails.
+        ''' </summary>
+        Public Shared Function FnStatus(ByVal bPass As Boolean) As String()
+            Return New String(2) {If(bPass, "-1", "0"), Nothing, Nothing}
+        End Function
+
+        ''' <summary>
         ''' Creates the tables of the schema file shipped beside the library, WELNONO.sql.
         ''' </summary>
         Public Sub FnCreateSchema()

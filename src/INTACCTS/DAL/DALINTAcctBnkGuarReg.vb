@@ -27,21 +27,21 @@ Namespace INTACCTS.DAL
         ''' Slot 0 "0" when no register entry has that product and account.
         ''' </summary>
         Public Function FnCheckAcctID(ByVal strUniqueID As String, ByVal strPrdID As String, ByVal strAcctID As String) As String()
-            Return FnStatus(objDB.FnExecScalar("SELECT 1 FROM INT_tBnkGuarntReg WHERE PrdID = @p0 AND AcctID = @p1", strPrdID, strAcctID))
+            Return DAL_WELNONO.clsWELNONO.FnStatus(objDB.FnExecScalar("SELECT 1 FROM INT_tBnkGuarntReg WHERE PrdID = @p0 AND AcctID = @p1", strPrdID, strAcctID) <> "")
         End Function
 
         ''' <summary>
         ''' Slot 0 "0" when there is no such customer.
         ''' </summary>
         Public Function FuncIsValidCusID(ByVal strUniqueID As String, ByVal strCusID As String) As String()
-            Return FnStatus(objDB.FnExecScalar("SELECT 1 FROM CUS_tCusMst WHERE CusID = @p0", strCusID))
+            Return DAL_WELNONO.clsWELNONO.FnStatus(objDB.FnExecScalar("SELECT 1 FROM CUS_tCusMst WHERE CusID = @p0", strCusID) <> "")
         End Function
 
         ''' <summary>
         ''' Slot 0 "-1" when the entry exists and so may be modified, "0" when it does not.
         ''' </summary>
         Public Function Fn_schkModBnkGuarntReg(ByVal strUniqueID As String, ByVal strBrID As String, ByVal strPrdID As String, ByVal strAcctID As String) As String()
-            Return FnStatus(FnBnkGuarntRegChk(strUniqueID, strBrID, strPrdID, strAcctID))
+            Return DAL_WELNONO.clsWELNONO.FnStatus(FnBnkGuarntRegChk(strUniqueID, strBrID, strPrdID, strAcctID) <> "")
         End Function
 
         ''' <summary>
@@ -49,10 +49,6 @@ Namespace INTACCTS.DAL
         ''' </summary>
         Public Function FnBnkGuarntRegChk(ByVal strUniqueID As String, ByVal strBrID As String, ByVal strPrdID As String, ByVal strAcctID As String) As String
             Return objDB.FnExecScalar("SELECT '-1'" & KEY, strBrID, strPrdID, strAcctID)
-        End Function
-
-        Private Shared Function FnStatus(ByVal strFound As String) As String()
-            Return New String(2) {If(strFound = "", "0", "-1"), Nothing, Nothing}
         End Function
     End Class
 End Namespace
