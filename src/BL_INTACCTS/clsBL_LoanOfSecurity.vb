@@ -62,9 +62,9 @@ Public Class clsBL_LoanOfSecurity
             ' Days are added first, then months, then years. AddMonths clamps to the month's last
             ' day, so the 31st plus one month lands on the 30th in a 30-day month. Changing this
             ' order can change the result.
-            dtmatr = Format(DateTime.Today.AddDays(ds.Tables("INV_tDeposit").Rows(0)("PeriodDays")), "dd-MM-yyyy")
-            dtmatr = Format(dtmatr.AddMonths(ds.Tables("INV_tDeposit").Rows(0)("PeriodMonths")), "dd-MM-yyyy")
-            dtmatr = Format(dtmatr.AddYears(ds.Tables("INV_tDeposit").Rows(0)("PeriodYears")), "dd-MM-yyyy")
+            dtmatr = Date.ParseExact(Format(DateTime.Today.AddDays(ds.Tables("INV_tDeposit").Rows(0)("PeriodDays")), "dd-MM-yyyy"), "dd-MM-yyyy", Globalization.CultureInfo.InvariantCulture)
+            dtmatr = Date.ParseExact(Format(dtmatr.AddMonths(ds.Tables("INV_tDeposit").Rows(0)("PeriodMonths")), "dd-MM-yyyy"), "dd-MM-yyyy", Globalization.CultureInfo.InvariantCulture)
+            dtmatr = Date.ParseExact(Format(dtmatr.AddYears(ds.Tables("INV_tDeposit").Rows(0)("PeriodYears")), "dd-MM-yyyy"), "dd-MM-yyyy", Globalization.CultureInfo.InvariantCulture)
 
             Return dtmatr
             'Date maturity calculation End**************************

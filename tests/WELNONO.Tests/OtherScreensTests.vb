@@ -65,7 +65,10 @@ Public Class OtherScreensTests
         Dim ds As New DataSet, env() As Collection = Nothing
         Dim xml = Screen({<INV_tDeposit><PeriodDays>20</PeriodDays><PeriodMonths>1</PeriodMonths><PeriodYears>2</PeriodYears></INV_tDeposit>})
         Call New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage().FuncGetXMLString(xml, env, ds, "")
-        Assert.Equal(Date.Today.AddDays(20).AddMonths(1).AddYears(2), New clsBL_LoanOfSecurity With {.ScrXmlSchema = ""}.FnExpirydtn(ds))
+        For Each culture As String In {"hi-IN", "en-US"}
+            Globalization.CultureInfo.CurrentCulture = New Globalization.CultureInfo(culture)
+            Assert.Equal(Date.Today.AddDays(20).AddMonths(1).AddYears(2), New clsBL_LoanOfSecurity With {.ScrXmlSchema = ""}.FnExpirydtn(ds))
+        Next
     End Sub
 
     ' The varied header row second, then first: each row is checked, the first failure is the only
@@ -132,6 +135,12 @@ Public Class OtherScreensTests
         Dim r = If(job = "Rec", bl.FnRecordValidation("u", xml), If(job = "Del", bl.FnChkDelBnkGuarntReg("u", xml), bl.FnKeyFieldValdtion("u", xml)))
         AssertResult(ok, codes, r)
         If codes.EndsWith("V002") Then Assert.Contains(If(job = "Rec", "Customer", "Guarantee No") & " does not exist", r(1))
+    End Sub
+
+    <Fact>
+    Public Sub BankGuaranteeKeyCheckPassesOnItsError()
+        Dim bl As New BLINTAcctBnkGuarReg With {.ScrXmlSchema = "", .ScrXmlCaption = Captions}
+        Assert.ThrowsAny(Of Exception)(Function() bl.FnKeyFieldValdtion("u", Screen({})))
     End Sub
 
     <Theory>

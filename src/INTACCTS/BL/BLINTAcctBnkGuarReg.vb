@@ -160,6 +160,7 @@ Public Class BLINTAcctBnkGuarReg
             Return strRet
         Catch ex As Exception
             strStackTrace = Err.Description
+            Throw
         End Try
     End Function
 
