@@ -63,14 +63,15 @@ Public Class IntAcctsTests
 
     <Theory, MemberData(NameOf(Screens))>
     Public Sub RecordRejectsPastMaturityOnlyWithoutMenu(ByVal name As String)
-        Dim run = Function(mnuId As String, matDt As String) As String
-                      Dim r As String() = Make(name).FnRecordValdtion(Screen({Record(matDt), Control()}, mnuId))
+        Dim run = Function(mnuId As String, matDt As String, busnsDt As String) As String
+                      Dim r As String() = Make(name).FnRecordValdtion(Screen({Record(matDt), Control()}, mnuId, busnsDt:=busnsDt))
                       Return r(0) & ":" & Codes(r(1))
                   End Function
-        Assert.Equal("0:", run("", "01/01/2000"))
-        Assert.Equal("-1:", run("", "31/12/2999"))
-        Assert.Equal("-1:", run("", ""))
-        Assert.Equal("-1:", run("M01", "01/01/2000"))
+        Assert.Equal("0:", run("", "01/01/2000", "15/12/2026"))
+        Assert.Equal("-1:", run("", "31/12/2999", "15/12/2026"))
+        Assert.Equal("-1:", run("", "", "15/12/2026"))
+        Assert.Equal("-1:", run("M01", "01/01/2000", "15/12/2026"))
+        Assert.Equal("-1:", run("", "02/01/2000", "01/01/2000"))
     End Sub
 
     <Theory, MemberData(NameOf(EchoScreens))>

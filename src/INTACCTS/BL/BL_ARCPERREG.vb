@@ -219,10 +219,10 @@ Public Class BL_ARCPERREG
                 ' This check runs only when no menu ID is supplied. An empty maturity date skips
                 ' it.
                 If dsDep.Tables(0).Rows(0)("MatDt") <> "" Then
-                    ' Compared with the server's Date.Today, not strBusnDt. A maturity date of
-                    ' today passes, yesterday gives status 0 with no message. An unparsable date
+                    ' Compared with the business date in strBusnDt. A maturity date of that day
+                    ' passes, the day before gives status 0 with no message. An unparsable date
                     ' throws.
-                    If Convert.ToDateTime(dsDep.Tables(0).Rows(0)("MatDt")) < Date.Today Then
+                    If Convert.ToDateTime(dsDep.Tables(0).Rows(0)("MatDt")) < Convert.ToDateTime(strBusnDt) Then
                         StrLclRet(0) = "0"
                     End If
                 End If

@@ -145,11 +145,11 @@ Namespace INTACCTS.BL
                     ' This check runs only when no menu ID is supplied. An empty maturity date
                     ' skips it.
                     If dsDep.Tables(0).Rows(0)("MatDt") <> "" Then
-                        ' Compared with the server's Date.Today, not the business date in
-                        ' strBusnDt. A maturity date of today passes, yesterday gives status 0. No
+                        ' Compared with the business date in strBusnDt. A maturity date of that
+                        ' day passes, the day before gives status 0. No
                         ' message is appended here. Convert.ToDateTime uses the current culture,
                         ' and an unparsable value throws.
-                        If Convert.ToDateTime(dsDep.Tables(0).Rows(0)("MatDt")) < Date.Today Then
+                        If Convert.ToDateTime(dsDep.Tables(0).Rows(0)("MatDt")) < Convert.ToDateTime(strBusnDt) Then
                             StrLclRet(0) = "0"
                         End If
                     End If

@@ -242,7 +242,7 @@ Namespace INTACCTS.BL
 
         Public Function FnRecordValdtion(ByVal strxml As String) As String()
             ' Record-level check. It runs only when evMnuId is empty, and a maturity date before
-            ' today sets the result to 0.
+            ' the business date sets the result to 0.
             Try
                 ' Counters initialisation
                 IntResult = -1
@@ -260,10 +260,10 @@ Namespace INTACCTS.BL
                 If strMnuID = "" Then
                     ' An empty MatDt skips the date check.
                     If dsDep.Tables(0).Rows(0).Item("MatDt") <> "" Then
-                        ' DateTime.Today is midnight, so a maturity date of today still passes.
+                        ' The business date has no time part, so a maturity date on it still passes.
                         ' Text that Convert.ToDateTime cannot parse with the current culture
                         ' throws, and the exception is rethrown.
-                        If Convert.ToDateTime(dsDep.Tables(0).Rows(0).Item("MatDt")) < DateTime.Today Then
+                        If Convert.ToDateTime(dsDep.Tables(0).Rows(0).Item("MatDt")) < Convert.ToDateTime(strBusnDt) Then
                             'matured date is checked with present date
                             StrLclRet(0) = "0"
                         End If

@@ -161,9 +161,9 @@ Namespace INTACCTS.BL
 
                 If strMnuID = "" Then
                     If dsDep.Tables(0).Rows(0).Item("MatDt") <> "" Then
-                        ' Comparing with midnight today lets a maturity date of today pass.
+                        ' Comparing with the business date lets a maturity date on that day pass.
                         ' Unparseable text throws and is rethrown.
-                        If Convert.ToDateTime(dsDep.Tables(0).Rows(0).Item("MatDt")) < DateTime.Today Then
+                        If Convert.ToDateTime(dsDep.Tables(0).Rows(0).Item("MatDt")) < Convert.ToDateTime(strBusnDt) Then
                             'matured date is checked with present date
                             StrLclRet(0) = "0"
                         End If

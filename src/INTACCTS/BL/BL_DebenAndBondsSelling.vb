@@ -136,9 +136,9 @@ Public Class BL_DebenAndBondsSelling
 
                 ' An empty MatDt skips the check. Other text is parsed with the current culture.
                 If dsDep.Tables(0).Rows(0)("MatDt") <> "" Then
-                    ' Date.Today has no time part, so today's date passes and a date one day
+                    ' The business date has no time part, so that date passes and a date one day
                     ' earlier gives "0".
-                    If Convert.ToDateTime(dsDep.Tables(0).Rows(0)("MatDt")) < Date.Today() Then StrLclRet(0) = "0"
+                    If Convert.ToDateTime(dsDep.Tables(0).Rows(0)("MatDt")) < Convert.ToDateTime(strBusnDt) Then StrLclRet(0) = "0"
                 End If
 
                 ' A past date sets only the code. No message is added to StrErrMsg.

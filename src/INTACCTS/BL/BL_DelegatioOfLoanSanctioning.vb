@@ -139,9 +139,9 @@ Public Class BL_DelegatioOfLoanSanctioning
                 ' An empty MatDt skips the check. A non-empty value is parsed with the current
                 ' culture.
                 If dsDep.Tables(0).Rows(0)("MatDt") <> "" Then
-                    ' Date.Today has no time part, so a maturity date of today passes and one day
-                    ' before today gives "0".
-                    If Convert.ToDateTime(dsDep.Tables(0).Rows(0)("MatDt")) < Date.Today() Then StrLclRet(0) = "0"
+                    ' The business date has no time part, so a maturity date on it passes and one
+                    ' day before it gives "0".
+                    If Convert.ToDateTime(dsDep.Tables(0).Rows(0)("MatDt")) < Convert.ToDateTime(strBusnDt) Then StrLclRet(0) = "0"
                 End If
 
                 ' A past date changes only the code. Nothing is appended to StrErrMsg.

@@ -208,8 +208,8 @@ Public Class BL_FORECLO
     End Function
 
     ''' <summary>
-    ''' Record-level check. When the request carries no menu ID, a maturity date earlier than today
-    ''' fails.
+    ''' Record-level check. When the request carries no menu ID, a maturity date earlier than the
+    ''' business date fails.
     ''' </summary>
     Public Function FnRecordValdtion(ByVal strxml As String) As String()
         Try
@@ -224,9 +224,8 @@ Public Class BL_FORECLO
             If strMnuID = "" Then
                 If dsDep.Tables(0).Rows(0).Item("MatDt") <> "" Then
                     ' Parsing uses the current thread culture, and the value is compared with the
-                    ' machine's date rather than the business date. A maturity date equal to today
-                    ' passes.
-                    If Convert.ToDateTime(dsDep.Tables(0).Rows(0).Item("MatDt")) < System.DateTime.Today Then
+                    ' business date. A maturity date equal to it passes.
+                    If Convert.ToDateTime(dsDep.Tables(0).Rows(0).Item("MatDt")) < Convert.ToDateTime(strBusnDt) Then
                         StrLclRet(0) = "0"
                     End If
                 End If

@@ -164,9 +164,9 @@ Public Class BL_FileRevReg
             If CStr(strMnuID) = "" Then
                 ' An empty maturity date skips the check and leaves the status at -1.
                 If dsDep.Tables(0).Rows(0)("MatDt") <> "" Then
-                    ' Today has no time part, so a maturity date equal to today passes. The text
-                    ' is parsed with the server's current culture.
-                    If Convert.ToDateTime(dsDep.Tables(0).Rows(0)("MatDt")) < Today Then
+                    ' The business date has no time part, so a maturity date equal to it passes.
+                    ' The text is parsed with the server's current culture.
+                    If Convert.ToDateTime(dsDep.Tables(0).Rows(0)("MatDt")) < Convert.ToDateTime(strBusnDt) Then
                         StrLclRet(0) = "0"
                     End If
                 End If

@@ -196,9 +196,9 @@ Public Class BL_FileReviewupto15lakhs
                 ' An empty MatDt skips the date check. Otherwise MatDt must parse as a date, and a
                 ' value that does not parse throws.
                 If dsDep.Tables(0).Rows(0)("MatDt") <> "" Then
-                    ' Only a date strictly before today fails. For example, yesterday gives "0",
-                    ' while today or later leaves "-1".
-                    If Convert.ToDateTime(dsDep.Tables(0).Rows(0)("MatDt")) < Date.Today Then
+                    ' Only a date strictly before the business date fails. For example, the day
+                    ' before gives "0", while that date or later leaves "-1".
+                    If Convert.ToDateTime(dsDep.Tables(0).Rows(0)("MatDt")) < Convert.ToDateTime(strBusnDt) Then
                         StrLclRet(0) = "0"
                     End If
                 End If

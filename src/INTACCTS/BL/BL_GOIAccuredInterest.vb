@@ -82,7 +82,7 @@ Public Class BL_GOIAccuredInterest
             If strMnuID = "" Then
                 If dsDep.Tables(0).Rows(0).Item("MatDt") <> "" Then
                     ' Convert.ToDateTime throws on a date string it cannot parse.
-                    If Convert.ToDateTime(dsDep.Tables(0).Rows(0).Item("MatDt")) < Date.Today Then StrLclRet(0) = "0"
+                    If Convert.ToDateTime(dsDep.Tables(0).Rows(0).Item("MatDt")) < Convert.ToDateTime(strBusnDt) Then StrLclRet(0) = "0"
                 End If
                 If StrLclRet(0) = "0" Then IntResult = 0
             ElseIf strMnuID = "DM14" Then

@@ -145,8 +145,8 @@ Public Class BL_GriReg
         End Try
     End Function
     ''' <summary>
-    ''' Without a menu ID, a maturity date before today fails the check. A maturity date of today
-    ''' passes, because the comparison is strict. A blank MatDt skips the check.
+    ''' Without a menu ID, a maturity date before the business date fails the check. A maturity
+    ''' date on it passes, because the comparison is strict. A blank MatDt skips the check.
     ''' </summary>
     Public Function FnRecordValdtion(ByVal strxml As String) As String()
         Try
@@ -158,8 +158,8 @@ Public Class BL_GriReg
             If strMnuID = "" Then
                 If dsDep.Tables(0).Rows(0).Item("MatDt") <> "" Then
                     ' Convert.ToDateTime throws on text it cannot parse. The comparison uses the
-                    ' server's current date.
-                    If Convert.ToDateTime(dsDep.Tables(0).Rows(0).Item("MatDt")) < Date.Today Then StrLclRet(0) = "0"
+                    ' business date.
+                    If Convert.ToDateTime(dsDep.Tables(0).Rows(0).Item("MatDt")) < Convert.ToDateTime(strBusnDt) Then StrLclRet(0) = "0"
                 End If
                 If StrLclRet(0) = "0" Then IntResult = 0
             ElseIf strMnuID = "DM14" Then

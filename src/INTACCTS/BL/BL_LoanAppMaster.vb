@@ -189,9 +189,9 @@ Public Class BL_LoanAppMaster
                 'Maturity Date<Current Date
                 If dsDep.Tables(0).Rows(0).Item("MatDt") <> "" Then
                     ' Convert.ToDateTime parses with the current culture, so MatDt must be in the
-                    ' server's date format. Date.Today has no time part and the test is strict, so
-                    ' yesterday's date gives 0 and today's gives -1.
-                    If Convert.ToDateTime(dsDep.Tables(0).Rows(0).Item("MatDt")) < Date.Today Then
+                    ' server's date format. The business date has no time part and the test is
+                    ' strict, so the day before it gives 0 and the date itself gives -1.
+                    If Convert.ToDateTime(dsDep.Tables(0).Rows(0).Item("MatDt")) < Convert.ToDateTime(strBusnDt) Then
                         StrLclRet(0) = "0"
                     End If
                 End If

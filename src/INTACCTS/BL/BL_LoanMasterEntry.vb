@@ -110,9 +110,9 @@ Namespace INTACCTS.BL
                 ' The maturity check runs only when no menu ID is supplied.
                 If strMnuID = "" Then
                     If dsDep.Tables(0).Rows(0)("MatDt") <> "" Then
-                        ' The maturity date is compared with the system date, not with evBusnsDt.
+                        ' The maturity date is compared with the business date, evBusnsDt.
                         ' An empty MatDt skips the check.
-                        If Convert.ToDateTime(dsDep.Tables(0).Rows(0)("MatDt")) < DateTime.Today Then
+                        If Convert.ToDateTime(dsDep.Tables(0).Rows(0)("MatDt")) < Convert.ToDateTime(strBusnDt) Then
                             StrLclRet(0) = "0"
                         End If
                     End If

@@ -185,9 +185,9 @@ Namespace INTACCTS.BL
           ' -- It Means its From Record Validation
           ' -- Maturity Date Greater than Application date Or Equal
           If dsDep.Tables(0).Rows(0).Item("MatDt") <> "" Then
-            ' The date is compared with the machine's Date.Today at midnight, so a maturity date
-            ' of today passes and yesterday fails. A date string that cannot be parsed throws.
-            If Convert.ToDateTime(dsDep.Tables(0).Rows(0).Item("MatDt")) < Date.Today Then
+            ' The date is compared with the business date, so a maturity date on that day
+            ' passes and the day before fails. A date string that cannot be parsed throws.
+            If Convert.ToDateTime(dsDep.Tables(0).Rows(0).Item("MatDt")) < Convert.ToDateTime(strBusnDt) Then
               StrLclRet(0) = "0"
             End If
           End If

@@ -136,8 +136,8 @@ Public Class BL_PENWAIREG
             strBusnDt = objBSyGen.FnRtnEntColValue(ColnEntVar, "evBusnsDt")
             If strMnuID = "" Then
                 ' Applies only when no menu ID is sent. An empty MatDt skips the test. The
-                ' maturity date is compared with the server's current date, not with evBusnsDt.
-                If dsDep.Tables(0).Rows(0)("MatDt") <> "" Then If CDate(dsDep.Tables(0).Rows(0)("MatDt")) < Date.Today Then StrLclRet(0) = "0"
+                ' maturity date is compared with the business date, evBusnsDt.
+                If dsDep.Tables(0).Rows(0)("MatDt") <> "" Then If CDate(dsDep.Tables(0).Rows(0)("MatDt")) < CDate(strBusnDt) Then StrLclRet(0) = "0"
                 ' A past maturity date only changes the status and adds no message.
                 If StrLclRet(0) = "0" Then IntResult = 0
             ElseIf strMnuID = "DM14" Then

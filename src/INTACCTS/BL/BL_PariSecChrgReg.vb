@@ -106,9 +106,9 @@ Namespace INTACCTS.BL
           ' -- It Means its From Record Validation
           ' -- Maturity Date Greater than Application date Or Equal
           If dsDep.Tables(0).Rows(0).Item("MatDt") <> "" Then
-            ' The date is compared with the machine's current date, so today passes and yesterday
+            ' The date is compared with the business date, so that day passes and the day before
             ' fails. A date string that cannot be parsed throws.
-            If Convert.ToDateTime(dsDep.Tables(0).Rows(0).Item("MatDt")) < Date.Today Then
+            If Convert.ToDateTime(dsDep.Tables(0).Rows(0).Item("MatDt")) < Convert.ToDateTime(strBusnDt) Then
               StrLclRet(0) = "0"
             End If
           End If

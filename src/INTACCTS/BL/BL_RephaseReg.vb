@@ -245,7 +245,7 @@ Namespace INTACCTS.BL
 #Region "Record level Validation against Business requirements and conditions."
         ''' <summary>
         ''' Record-level check. Only requests with no evMnuId are checked. For them, a maturity date
-        ''' before today gives result "0" and adds no message.
+        ''' before the business date gives result "0" and adds no message.
         ''' </summary>
         Public Function FnRecordValdtion(ByVal strxml As String) As String()
             Try
@@ -272,10 +272,10 @@ Namespace INTACCTS.BL
                     ' An empty MatDt skips the check. A value Convert.ToDateTime cannot parse
                     ' throws, and the exception goes to the caller.
                     If dsDep.Tables(0).Rows(0)("MatDt") <> "" Then
-                        ' Only a date strictly earlier fails. With today the 10th, a maturity on
-                        ' the 9th gives "0" and one on the 10th passes. The comparison uses the
-                        ' server date, not evBusnsDt.
-                        If Date.Compare(Convert.ToDateTime(dsDep.Tables(0).Rows(0)("MatDt")), Date.Today) < 0 Then
+                        ' Only a date strictly earlier fails. With the business date the 10th, a
+                        ' maturity on the 9th gives "0" and one on the 10th passes. The comparison
+                        ' uses evBusnsDt.
+                        If Date.Compare(Convert.ToDateTime(dsDep.Tables(0).Rows(0)("MatDt")), Convert.ToDateTime(strBusnDt)) < 0 Then
                             StrLclRet(0) = "0"
                         End If
                     End If

@@ -221,9 +221,9 @@ Public Class BL_STALAPPMAS
                 ' An empty maturity date skips the check.
                 If dsDep.Tables(0).Rows(0)("MatDt") <> "" Then
                     ' The date is parsed with the current culture, not hi-IN. It is compared with
-                    ' the machine's date at midnight, so a maturity of today passes and yesterday
+                    ' the business date, so a maturity on that day passes and the day before
                     ' fails. A failure sets the flag but adds no message.
-                    If Convert.ToDateTime(dsDep.Tables(0).Rows(0)("MatDt")) < Today Then
+                    If Convert.ToDateTime(dsDep.Tables(0).Rows(0)("MatDt")) < Convert.ToDateTime(strBusnDt) Then
                         StrLclRet(0) = "0"
                     End If
                 End If

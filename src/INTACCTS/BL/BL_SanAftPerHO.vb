@@ -241,8 +241,8 @@ Public Class BL_SanAftPerHO
 
 #Region "Record level Validation against Business requirements and conditions."
     ''' <summary>
-    ''' Only requests with no evMnuId are checked. A maturity date before today gives result "0" and
-    ''' adds no message.
+    ''' Only requests with no evMnuId are checked. A maturity date before the business date gives
+    ''' result "0" and adds no message.
     ''' </summary>
     Public Function FnRecordValdtion(ByVal strxml As String) As String()
         Try
@@ -268,9 +268,9 @@ Public Class BL_SanAftPerHO
             If strMnuID = "" Then
                 ' An empty MatDt skips the check. An unparseable value throws to the caller.
                 If dsDep.Tables(0).Rows(0)("MatDt") <> "" Then
-                    ' Only a strictly earlier date fails. With today the 10th, the 9th gives "0"
-                    ' and the 10th passes. The comparison uses the server date, not evBusnsDt.
-                    If Date.Compare(Convert.ToDateTime(dsDep.Tables(0).Rows(0)("MatDt")), Date.Today) < 0 Then
+                    ' Only a strictly earlier date fails. With the business date the 10th, the 9th
+                    ' gives "0" and the 10th passes. The comparison uses evBusnsDt.
+                    If Date.Compare(Convert.ToDateTime(dsDep.Tables(0).Rows(0)("MatDt")), Convert.ToDateTime(strBusnDt)) < 0 Then
                         StrLclRet(0) = "0"
                     End If
                 End If

@@ -183,7 +183,7 @@ Public Class BL_TRANIND
                 ' not hi-IN.
                 If dsDep.Tables(0).Rows(0).Item("MatDt") <> "" Then
                     'Maturity Date validation
-                    If Convert.ToDateTime(dsDep.Tables(0).Rows(0).Item("MatDt")) < Date.Today Then
+                    If Convert.ToDateTime(dsDep.Tables(0).Rows(0).Item("MatDt")) < Convert.ToDateTime(strBusnDt) Then
                         ' A past maturity sets only the status flag. No message is appended.
                         StrLclRet(0) = "0"
                     End If

@@ -179,8 +179,8 @@ Public Class ClsBL_PanelValuers 'Function,validation class
         End Try
     End Function
     ''' <summary>
-    ''' Record checks. With no menu id, a maturity date earlier than today fails the record, and no
-    ''' message is appended for it.
+    ''' Record checks. With no menu id, a maturity date earlier than the business date fails the
+    ''' record, and no message is appended for it.
     ''' </summary>
     Public Function FnRecordValdtion(ByVal strxml As String) As String()
         Try
@@ -193,10 +193,10 @@ Public Class ClsBL_PanelValuers 'Function,validation class
             If strMnuID = "" Then
                 ' An empty MatDt skips the date check.
                 If dsDep.Tables(0).Rows(0)("MatDt") <> "" Then
-                    ' Compares with the machine's Date.Today, not the evBusnsDt read above. Text
-                    ' that does not parse as a date in the current culture throws. Example: a
-                    ' MatDt one day before today gives slot 0 "0".
-                    If Convert.ToDateTime(dsDep.Tables(0).Rows(0)("MatDt")) < Date.Today Then
+                    ' Compares with the evBusnsDt read above. Text that does not parse as a date in
+                    ' the current culture throws. Example: a MatDt one day before the business
+                    ' date gives slot 0 "0".
+                    If Convert.ToDateTime(dsDep.Tables(0).Rows(0)("MatDt")) < Convert.ToDateTime(strBusnDt) Then
                         StrLclRet(0) = "0"
 
                     End If

@@ -212,10 +212,10 @@ Public Class BL_CCLEXPREG
             strBusnDt = objBSyGen.FnRtnEntColValue(ColnEntVar, "evBusnsDt")
             If strMnuID = "" Then
                 If dsDep.Tables(0).Rows(0)("MatDt") <> "" Then
-                    ' Date.Today carries no time, so a maturity date of today passes and only
-                    ' earlier dates fail. For example, with today as the 10th, the 9th fails and
-                    ' the 10th passes. The text is parsed with the current culture.
-                    If Convert.ToDateTime(dsDep.Tables(0).Rows(0)("MatDt")) < Date.Today Then
+                    ' The business date carries no time, so a maturity date on it passes and only
+                    ' earlier dates fail. For example, with the business date the 10th, the 9th
+                    ' fails and the 10th passes. The text is parsed with the current culture.
+                    If Convert.ToDateTime(dsDep.Tables(0).Rows(0)("MatDt")) < Convert.ToDateTime(strBusnDt) Then
                         StrLclRet(0) = "0"
                     End If
                 End If
@@ -545,7 +545,7 @@ Public Class BL_CLEAREGPRO
             strBusnDt = objBSyGen.FnRtnEntColValue(ColnEntVar, "evBusnsDt")
             If strMnuID = "" Then
                 If dsDep.Tables(0).Rows(0)("MatDt") <> "" Then
-                    If Convert.ToDateTime(dsDep.Tables(0).Rows(0)("MatDt")) < Date.Today Then
+                    If Convert.ToDateTime(dsDep.Tables(0).Rows(0)("MatDt")) < Convert.ToDateTime(strBusnDt) Then
                         StrLclRet(0) = "0"
                     End If
                 End If

@@ -197,11 +197,11 @@ Public Class BL_SARPERREG
             If strMnuID = "" Then
                 ' An empty MatDt skips the date check.
                 If dsDep.Tables(0).Rows(0)("MatDt") <> "" Then
-                    ' Compares against the server's Date.Today, not evBusnsDt. Because the test is
-                    ' strict, an entry maturing today passes. For example, if today is 10 June, 9
-                    ' June gives "0" and 10 June gives "-1". Convert.ToDateTime parses with the
+                    ' Compares against the business date, evBusnsDt. Because the test is strict, an
+                    ' entry maturing on it passes. For example, if it is 10 June, 9 June gives "0"
+                    ' and 10 June gives "-1". Convert.ToDateTime parses with the
                     ' current culture, and an unparseable value throws.
-                    If Convert.ToDateTime(dsDep.Tables(0).Rows(0)("MatDt")) < Date.Today Then
+                    If Convert.ToDateTime(dsDep.Tables(0).Rows(0)("MatDt")) < Convert.ToDateTime(strBusnDt) Then
                         StrLclRet(0) = "0"
                     End If
                 End If
@@ -336,9 +336,9 @@ Public Class BL_SLPLRegister
             ' The maturity check runs only when the request carries no menu ID.
             If strMnuID = "" Then
                 If dsDep.Tables(0).Rows(0)("MatDt") <> "" Then
-                    ' Compares against the server's Date.Today with a strict test, so an entry
-                    ' maturing today passes.
-                    If Convert.ToDateTime(dsDep.Tables(0).Rows(0)("MatDt")) < Date.Today Then
+                    ' Compares against the business date with a strict test, so an entry maturing
+                    ' on it passes.
+                    If Convert.ToDateTime(dsDep.Tables(0).Rows(0)("MatDt")) < Convert.ToDateTime(strBusnDt) Then
                         StrLclRet(0) = "0"
                     End If
                 End If
