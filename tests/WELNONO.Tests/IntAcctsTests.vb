@@ -57,6 +57,7 @@ Public Class IntAcctsTests
         Assert.Equal("0:V015", Keys(name, "M01", good, {"001", "P01", "0000009"}))
         Assert.Equal("0:V012,V015", Keys(name, "M01", good, {"003", "P01", "0000001"}))
         Assert.Equal("0:V009,V015", Keys(name, "M01", {"001", "P09", "0000001"}, good))
+        Assert.Equal("0:V009", Keys(name, "M01", {"001", "P08", "0000008"}))
         Assert.Equal("0:V012", Keys(name, "M02", {"002", "P01", "0000002"}))
         Assert.Equal("-1:", Keys(name, "M01"))
     End Sub

@@ -103,6 +103,7 @@ Public Class BL_ARCPERREG
                 End If
 
 
+                StrLclRet(0) = "-1"
                 ' An empty result means no account matches this branch, product and account ID.
                 If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, CStr(dsHdrDet.Tables(0).Rows(inti)("BrID")), CStr(dsHdrDet.Tables(0).Rows(inti)("PrdID")), CStr(dsHdrDet.Tables(0).Rows(inti)("AcctID"))) = "" Then
                     StrLclRet(0) = "0"

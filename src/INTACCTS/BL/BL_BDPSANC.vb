@@ -32,7 +32,7 @@ Namespace INTACCTS.BL
 
         ''' <summary>
         ''' Slot 0 is the check flag: "-1" while checks pass and "0" once one fails; it is set back
-        ''' to "-1" before each header row's product check.
+        ''' to "-1" before each header row's product check and again before its account check.
         ''' </summary>
         Private StrLclRet(2) As String
 
@@ -138,6 +138,7 @@ Namespace INTACCTS.BL
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V009", "VALIDATION", objTDll.FNReadResource("V009", strLang, "MSG"), "")
                         'function check the inputed product is present in the DB table
                     End If
+                    StrLclRet(0) = "-1"
                     'validating the saving account no
                     If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(inti).Item("BrID"), dsHdrDet.Tables(0).Rows(inti).Item("PrdID"), dsHdrDet.Tables(0).Rows(inti).Item("AcctID")) = "" Then
                         ' An empty result means the account number does not belong to this branch

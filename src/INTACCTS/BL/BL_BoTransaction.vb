@@ -116,6 +116,7 @@ Namespace INTACCTS.BL
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V009", "VALIDATION", objTDll.FNReadResource("V009", strLang, "MSG"), "")
                         'function check the inputed product is present in the DB table
                     End If
+                    StrLclRet(0) = "-1"
                     'validating the saving account no
                     If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(inti).Item("BrID"), dsHdrDet.Tables(0).Rows(inti).Item("PrdID"), dsHdrDet.Tables(0).Rows(inti).Item("AcctID")) = "" Then
                         StrLclRet(0) = "0"

@@ -99,6 +99,7 @@ Public Class BL_DDCJLARegister
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V009", "VALIDATION", objTDll.FNReadResource("V009", strLang, "MSG"), "")
                 End If
 
+                StrLclRet(0) = "-1"
                 ''To check the gl account number is valid or not
                 If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("BrID"), dsHdrDet.Tables(0).Rows(inti)("PrdID"), dsHdrDet.Tables(0).Rows(inti)("AcctID")) = "" Then
                     ' An empty result counts as an invalid account.

@@ -98,6 +98,7 @@ Public Class BL_DebenAndBondsSelling
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V009", "VALIDATION", objTDll.FNReadResource("V009", strLang, "MSG"), "")
                 End If
 
+                StrLclRet(0) = "-1"
                 ''To check the gl account number is valid or not
                 If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("BrID"), dsHdrDet.Tables(0).Rows(inti)("PrdID"), dsHdrDet.Tables(0).Rows(inti)("AcctID")) = "" Then
                     ' An empty result is taken as an invalid account.

@@ -99,6 +99,7 @@ Public Class BL_FORECLO
                 End If
 
 
+                StrLclRet(0) = "-1"
                 ' An empty result means no account matches this branch, product and account
                 ' number.
                 If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("BrID"), dsHdrDet.Tables(0).Rows(inti)("PrdID"), dsHdrDet.Tables(0).Rows(inti)("AcctID")) = "" Then

@@ -124,6 +124,7 @@ Public Class BL_FileRevReg
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V009", "VALIDATION", objTDll.FNReadResource("V009", strLang, "MSG"), "")
                 End If
 
+                StrLclRet(0) = "-1"
                 'Check Is valid Account No
                 If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("BrID"), dsHdrDet.Tables(0).Rows(inti)("PrdID"), dsHdrDet.Tables(0).Rows(inti)("AcctID")) = "" Then StrLclRet(0) = "0"
                 If StrLclRet(0) <> "-1" Then

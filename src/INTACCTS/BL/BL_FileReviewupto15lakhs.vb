@@ -87,6 +87,7 @@ Public Class BL_FileReviewupto15lakhs
                 End If
 
 
+                StrLclRet(0) = "-1"
                 ' The account must exist under the given branch and product.
                 If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("BrID"), dsHdrDet.Tables(0).Rows(inti)("PrdID"), dsHdrDet.Tables(0).Rows(inti)("AcctID")) = "" Then
                     StrLclRet(0) = "0"

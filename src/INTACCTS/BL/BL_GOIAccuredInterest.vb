@@ -55,6 +55,7 @@ Public Class BL_GOIAccuredInterest
                     IntResult = 0
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V009", "VALIDATION", objTDll.FNReadResource("V009", strLang, "MSG"), "")
                 End If
+                StrLclRet(0) = "-1"
                 If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(inti).Item("BrID"), dsHdrDet.Tables(0).Rows(inti).Item("PrdID"), dsHdrDet.Tables(0).Rows(inti).Item("AcctID")) = "" Then StrLclRet(0) = "0"
                 If StrLclRet(0) <> "-1" Then
                     IntResult = 0

@@ -74,6 +74,7 @@ Namespace INTACCTS.BL
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V009", "VALIDATION", objTDll.FNReadResource("V009", strLang, "MSG"), "")
                     End If
 
+                    StrLclRet(0) = "-1"
                     ''Check the existence of Account Number
                     If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("BrID"), dsHdrDet.Tables(0).Rows(inti)("PrdID"), dsHdrDet.Tables(0).Rows(inti)("AcctID")) = "" Then
                         ' An empty result means no account exists for this branch, product and

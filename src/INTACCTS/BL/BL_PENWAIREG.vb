@@ -68,6 +68,7 @@ Public Class BL_PENWAIREG
                 If StrLclRet(0) <> "-1" Then IntResult = 0 : StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V009", "VALIDATION", objTDll.FNReadResource("V009", strLang, "MSG"))
 
 
+                StrLclRet(0) = "-1"
                 ' An empty result means no such account exists under the header branch and
                 ' product.
                 If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, CStr(dsHdrDet.Tables(0).Rows(inti)("BrID")), CStr(dsHdrDet.Tables(0).Rows(inti)("PrdID")), CStr(dsHdrDet.Tables(0).Rows(inti)("AcctID"))) = "" Then StrLclRet(0) = "0"

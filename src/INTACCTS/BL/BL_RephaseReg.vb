@@ -125,6 +125,7 @@ Namespace INTACCTS.BL
                         StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V009", "VALIDATION", objTDll.FNReadResource("V009", strLang, "MSG"))
                     End If
 
+                    StrLclRet(0) = "-1"
                     ' An empty result means no such account number exists under this branch and
                     ' product, which leads to the V015 message.
                     If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, CType(dsHdrDet.Tables(0).Rows(inti)("BrID"), String), CType(dsHdrDet.Tables(0).Rows(inti)("PrdID"), String), CType(dsHdrDet.Tables(0).Rows(inti)("AcctID"), String)) = "" Then

@@ -75,6 +75,7 @@ Public Class BL_TRANIND
                     IntResult = 0
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V009", "VALIDATION", objTDll.FNReadResource("V009", strLang:=strLang, strMsgType:="MSG"))
                 End If
+                StrLclRet(0) = "-1"
                 ' The account lookup uses branch, product and account ID, and an empty result
                 ' means no match.
                 If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(inti).Item("BrID"), dsHdrDet.Tables(0).Rows(inti).Item("PrdID"), dsHdrDet.Tables(0).Rows(inti).Item("AcctID")) = "" Then

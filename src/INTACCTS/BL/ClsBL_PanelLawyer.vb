@@ -54,8 +54,8 @@ Public Class ClsBL_PanelLawyer 'Function,validation class
     Public Function FnKeyFieldValdtion(ByVal strUniqueID As String, ByVal strXML As String, ByVal strOprBrID As String) As String()
         Try
             IntResult = -1
-            ' The flag is set back to "-1" before each header row's product check, so the V009
-            ' and V015 tests see only that row's product and account checks.
+            ' The flag is set back to "-1" before each header row's product check and its account
+            ' check, so the V009 and V015 tests each see only their own check on that row.
             StrLclRet(0) = "-1"
             dsDep = New DataSet
             objXMLMsg.FuncGetXMLString(strXML, ColnEntVar, dsDep, StrErrMsg, XMLSchema)
@@ -88,6 +88,7 @@ Public Class ClsBL_PanelLawyer 'Function,validation class
                 End If
 
 
+                StrLclRet(0) = "-1"
                 'start 
                 If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, CStr(dsHdrDet.Tables(0).Rows(inti)("BrID")), CStr(dsHdrDet.Tables(0).Rows(inti)("PrdID")), CStr(dsHdrDet.Tables(0).Rows(inti)("AcctID"))) = "" Then
                     StrLclRet(0) = "0"

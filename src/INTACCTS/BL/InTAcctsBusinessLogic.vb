@@ -66,7 +66,7 @@ Public Class BL_CCLEXPREG
         Try
             IntResult = -1
             ' StrLclRet(0) is a failure flag, set back to "-1" before each header row's product
-            ' check, so the V009 and V015 tests below see only that row's product and account.
+            ' and account checks, so the V009 and V015 tests below each see only their own check.
             StrLclRet(0) = "-1"
             'Retriving values from the XML to Collection and DS
             dsDep = New DataSet
@@ -103,6 +103,7 @@ Public Class BL_CCLEXPREG
                     IntResult = 0
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V009", "VALIDATION", objTDll.FNReadResource("V009", strLang, "MSG"), "")
                 End If
+                StrLclRet(0) = "-1"
                 If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("BrID"), dsHdrDet.Tables(0).Rows(inti)("PrdID"), dsHdrDet.Tables(0).Rows(inti)("AcctID")) = "" Then ' Checking Account is Present or Not
                     StrLclRet(0) = "0"
                 End If
@@ -451,6 +452,7 @@ Public Class BL_CLEAREGPRO
                     IntResult = 0
                     StrErrMsg = objXMLMsg.FuncAppendMessage(StrErrMsg, "V009", "VALIDATION", objTDll.FNReadResource("V009", strLang, "MSG"), "")
                 End If
+                StrLclRet(0) = "-1"
                 If objBLVldn.Fn_SAM_sSelChkACNo(strUniqueID, dsHdrDet.Tables(0).Rows(inti)("BrID"), dsHdrDet.Tables(0).Rows(inti)("PrdID"), dsHdrDet.Tables(0).Rows(inti)("AcctID")) = "" Then ' Checking Account is Present or Not
                     StrLclRet(0) = "0"
                 End If
