@@ -41,7 +41,6 @@ Namespace BL_Loans
       End Set
     End Property
     Public Function FnKeyFieldValdtion(ByVal strUniqueID As String, ByVal strXML As String, ByVal strOprBrID As String) As String()
-      Dim Val As String
       Try
 
         IntResult = -1
