@@ -20,11 +20,11 @@ Public Class BL_Educationlon
     Dim strMnuID, strOprBrID, strLang, strBusnDt, strOPRTN, strDatetime, strReadMsg, StrMsg, StrMsgParam, Strappend As String
 
     Dim StrtblNm, StrFldNm As String
-    Dim ObjWELNONO As New CLS_WELNONO
+    Dim ObjWELNONO As New clsWELNONO
     Dim objxml As New FRW.TTXMLMessage.clsXMLMessage
     Dim objdal As New clsDALBusnValidation
     Dim objdal1 As New DALINTAcctMaster
-    Dim objWELNONOGEN As New WELNONOGEN.CLS_WELNONOGEN
+    Dim objWELNONOGEN As New WELNONOGEN.clsWELNONOGEN
     ''' <summary>
     ''' Dates are parsed with this culture's format rather than the server's, so opening and
     ''' business dates must arrive in that form.

@@ -56,11 +56,4 @@ Namespace DAL_WELNONO
             FnExecScalar(File.ReadAllText(Path.Combine(AppContext.BaseDirectory, "WELNONO.sql")))
         End Sub
     End Class
-
-    ''' <summary>
-    ''' The second name under which some screens use clsWELNONO.
-    ''' </summary>
-    Public Class CLS_WELNONO
-        Inherits clsWELNONO
-    End Class
 End Namespace

@@ -15,11 +15,4 @@ Namespace WELNONOGEN
             Return ""
         End Function
     End Class
-
-    ''' <summary>
-    ''' The second name under which some screens use clsWELNONOGEN.
-    ''' </summary>
-    Public Class CLS_WELNONOGEN
-        Inherits clsWELNONOGEN
-    End Class
 End Namespace
