@@ -30,4 +30,10 @@ Namespace DAL_INTACCTS
     End Class
     Public Class DAL_STALAPPMAS
     End Class
+    ''' <summary>
+    ''' The relaxation screen's look-ups: those of DALINTAcctMaster.
+    ''' </summary>
+    Public Class DAL_RelaxationLSO
+        Inherits DAL_WELNONO.DALINTAcctMaster
+    End Class
 End Namespace

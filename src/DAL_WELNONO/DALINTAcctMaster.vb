@@ -20,21 +20,3 @@ Namespace DAL_WELNONO
         End Function
     End Class
 End Namespace
-
-Namespace DAL_INTACCTS
-    ''' <summary>
-    ''' The relaxation screen's look-ups: those of DALINTAcctMaster.
-    ''' </summary>
-    Public Class DAL_RelaxationLSO
-        Inherits DAL_WELNONO.DALINTAcctMaster
-    End Class
-End Namespace
-
-Namespace INTACCTS.DAL
-    ''' <summary>
-    ''' The account status screen's look-ups: those of DALINTAcctMaster.
-    ''' </summary>
-    Public Class DAL_ChngAcctStatus
-        Inherits DAL_WELNONO.DALINTAcctMaster
-    End Class
-End Namespace
