@@ -171,7 +171,7 @@ Public Class BLINTAcctMaster
         Dim dtsbusdate As DateTime
         Dim colParamfrgDeposit As Collection()
 
-        Dim strNext As String
+        Dim strHeadChk As String
         Dim strBrID, strProdCode, strGLHeadID As String
 
 
@@ -195,8 +195,8 @@ Public Class BLINTAcctMaster
             strGLHeadID = CType(ds.Tables(0).Rows(0)("GLHeadId"), String)
 
             ' Both "0" and an empty result mean the head does not match the product.
-            strNext = objdal1.FnChkHeadCode(struniqueid, strProdCode, strGLHeadID)
-            If (strNext = "0" Or strNext = "") Then
+            strHeadChk = objdal1.FnChkHeadCode(struniqueid, strProdCode, strGLHeadID)
+            If (strHeadChk = "0" Or strHeadChk = "") Then
                 ErrObj(0) = "0"
                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V011", "VALIDATION", objttdev.FNReadResource("V011", strLang, "MSG"), "")
             End If

@@ -99,12 +99,12 @@ Public Class BL_EducationAid
                 ' it returns "0".
                 arrData = objdal.FuncCheckAcctID(struniqueid, colParam)
                 If (arrData(0) = "-1") And (strOPRTN = "N") Then
-                    Dim strMsgParam, strCaption, strErrCode, strFldName As String
+                    Dim strMsgParam, strCaption, StrErrText, strFldName As String
                     Dim strBrName As String
                     strFldName = "AcctID"
                     strCaption = clsXMLMessage.FnReadCaption(_XMLSchema, strBrName, strFldName)
-                    strErrCode = objttdev.FNReadResource("V023", strLang, "MSG")
-                    strMsgParam = clsXMLMessage.FnAssgnMsgParam(strCaption, strErrCode)
+                    StrErrText = objttdev.FNReadResource("V023", strLang, "MSG")
+                    strMsgParam = clsXMLMessage.FnAssgnMsgParam(strCaption, StrErrText)
                     strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V023", "VALIDATION", strMsgParam, "")
                     arrData(0) = "0"
                 ElseIf (arrData(0) = "0") And (strOPRTN <> "N") Then
@@ -170,15 +170,15 @@ Public Class BL_EducationAid
             '--------------------------------HEAD Validation-----------------------
             strPrdID = ds.Tables(0).Rows(0)("PrdID")
             Dim glhead As String
-            Dim IsvalidProd As String
+            Dim strHeadChk As String
             glhead = ds.Tables(0).Rows(0)("GLHeadId")
 
             ' A reply of "0" or an empty reply both mean the head is not accepted for this
             ' product.
-            IsvalidProd = objdal1.FnChkHeadCode(struniqueid, strPrdID, glhead)
+            strHeadChk = objdal1.FnChkHeadCode(struniqueid, strPrdID, glhead)
 
 
-            If IsvalidProd = "0" Or IsvalidProd = "" Then
+            If strHeadChk = "0" Or strHeadChk = "" Then
                 arrData(0) = "0"
                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V011", "VALIDATION", objttdev.FNReadResource("V011", strLang, "MSG"), "")
             End If
@@ -211,12 +211,12 @@ Public Class BL_EducationAid
                 ' Unlike key validation, no operation tag is checked here: a "-1" from the data
                 ' layer is always rejected with V023.
                 If arrData(0) = "-1" Then
-                    Dim strMsgParam, strCaption, strErrCode, strFldName As String
+                    Dim strMsgParam, strCaption, StrErrText, strFldName As String
                     Dim strBrName As String
                     strFldName = "AcctID"
                     strCaption = clsXMLMessage.FnReadCaption(_XMLSchema, strBrName, strFldName)
-                    strErrCode = objttdev.FNReadResource("V023", strLang, "MSG")
-                    strMsgParam = clsXMLMessage.FnAssgnMsgParam(strCaption, strErrCode)
+                    StrErrText = objttdev.FNReadResource("V023", strLang, "MSG")
+                    strMsgParam = clsXMLMessage.FnAssgnMsgParam(strCaption, StrErrText)
                     strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V023", "VALIDATION", strMsgParam, "")
                     arrData(0) = "0"
                 Else

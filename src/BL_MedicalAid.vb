@@ -138,7 +138,7 @@ Public Class BL_MedicalAid
             Dim strret(2) As String
             Dim strGLId, strHdCode As String
             Dim dtBusnDt, dtCrtdDt As DateTime
-            Dim dmyRet As String
+            Dim strHeadChk As String
 
             Dim bRet(2) As String
             bRet(0) = "-1"
@@ -160,10 +160,10 @@ Public Class BL_MedicalAid
             strHdCode = dsxml.Tables(0).Rows(0)("PrdID")
             strGLId = dsxml.Tables(0).Rows(0)("GLHeadId")
 
-            dmyRet = objdal1.FnChkHeadCode(struniqueid, strHdCode, strGLId)
+            strHeadChk = objdal1.FnChkHeadCode(struniqueid, strHdCode, strGLId)
 
             ' Both an empty result and "0" count as a failed head-code check.
-            If dmyRet = "0" Or dmyRet = "" Then
+            If strHeadChk = "0" Or strHeadChk = "" Then
                 bRet(0) = "0"
                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V011", "VALIDATION", objttdev.FNReadResource("V011", strLang, "MSG"), "")
 

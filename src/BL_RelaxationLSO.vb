@@ -47,11 +47,11 @@ Public Class BL_RelaxationLSO
             Dim ColnEntVar() As Collection
             Dim StrAcctOpnDt, strPrncplOverDue, strFinlMatDt, strLstPrncplDeMnd As String
             Dim refstrMsgParam As String : Dim StrappendMsg As String
-            Dim arrstrAcctid(2), arrstrUniqueid(2), arrstrLogicValid(2), RetStrArr(2) As String
+            Dim arrstrAcctid(2), arrstrBrPrdValid(2), arrstrLogicValid(2), RetStrArr(2) As String
             refstrMsgParam = ""
             Dim chk As Boolean
             arrstrAcctid(0) = "-1"
-            arrstrUniqueid(0) = "-1"
+            arrstrBrPrdValid(0) = "-1"
             Dim xmlStr As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
             xmlStr.FuncGetXMLString(strxml, ColnEntVar, ds, strerrmsg, _ScrXmlSchema)
             strscreen = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evScrId")
@@ -72,16 +72,16 @@ Public Class BL_RelaxationLSO
             Dim blnSAM As Boolean = objSAM.FnIsValidBrId(struniqueid, CStr(ds.Tables(0).Rows(0)("BrID")), strOprBrID, strMnuID)
             If blnSAM = True Then
             Else
-                arrstrUniqueid(0) = "0"
+                arrstrBrPrdValid(0) = "0"
                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V012", "Validation", objttdev.FNReadResource("V012", strLang, "MSG"))
             End If
             Dim strPrdcode As String = CStr(ds.Tables(0).Rows(0)("PrdID"))
             If objdal1.FnChkProductID(struniqueid, strPrdcode) = "" Then
                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V009", "VALIDATION", objttdev.FNReadResource("V009", strLang, "MSG"))
-                arrstrUniqueid(0) = "0"
+                arrstrBrPrdValid(0) = "0"
             End If
             ' The account lookup runs only after branch and product both pass.
-            If arrstrUniqueid(0) = "-1" Then
+            If arrstrBrPrdValid(0) = "-1" Then
                 colParam = New Collection
                 colParam.Add(ds.Tables(0).Rows(0)("BrID"))
                 colParam.Add(ds.Tables(0).Rows(0)("PrdID"))
@@ -107,10 +107,10 @@ Public Class BL_RelaxationLSO
                     arrstrAcctid(0) = "-1"
                 End If
             Else
-                arrstrUniqueid(0) = "0"
+                arrstrBrPrdValid(0) = "0"
             End If
             ' Fails if either the account check or the branch and product checks failed.
-            If arrstrAcctid(0) = "0" Or arrstrUniqueid(0) = "0" Then
+            If arrstrAcctid(0) = "0" Or arrstrBrPrdValid(0) = "0" Then
                 RetStrArr(0) = "0"
             Else
                 RetStrArr(0) = "-1"

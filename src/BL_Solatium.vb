@@ -54,10 +54,10 @@ Public Class BL_Solatium
         Dim objSAMDAL As DAL_SAMCommon
 
         Dim strGLHeadId, strchkmsg As String
-        Dim strAcctHead() As String
+        Dim strPrdValid() As String
         Dim strPrdId As String
         Dim strRetVal As String
-        Dim strPrdCode(), strValDtChk() As String
+        Dim strPrdCode(), strBrValid() As String
 
         Dim varReadMsg, varMsgTitle, varAppend, varMsgId, varMsgboxchk, varReadStringMsg, varReadStringTitle As String
 
@@ -83,14 +83,14 @@ Public Class BL_Solatium
 
             ' Each array starts at "-1" (pass), and a check writes "0" to mark a failure.
             ReDim strReturnValue(2)
-            ReDim strAcctHead(2)
+            ReDim strPrdValid(2)
             ReDim strPrdCode(2)
-            ReDim strValDtChk(2)
+            ReDim strBrValid(2)
 
             strReturnValue(0) = "-1"
-            strAcctHead(0) = "-1"
+            strPrdValid(0) = "-1"
             strPrdCode(0) = "-1"
-            strValDtChk(0) = "-1"
+            strBrValid(0) = "-1"
 
             'This function checks the BranchID is in Branch Master
             strBrnID = dsKeyFrmVal.Tables(0).Rows(0)("BrID")
@@ -99,7 +99,7 @@ Public Class BL_Solatium
             blnValidBrnId = objSAMDAL.FnIsValidBrId(struniqueid, strBrnID, strOprBrID, strMnuID)
             If blnValidBrnId = True Then
             Else
-                strValDtChk(0) = "0"
+                strBrValid(0) = "0"
                 strerrmsg = objttxml.FuncAppendMessage(strerrmsg, "V012", "Validation", objttdev.FNReadResource("V012", strLang, "MSG"), "")
             End If
 
@@ -109,14 +109,13 @@ Public Class BL_Solatium
             ' Checking for the validity of the Product Code in Account Master table 
             If strRetVal = "" Then
                 strerrmsg = objttxml.FuncAppendMessage(strerrmsg, "V009", "VALIDATION", objttdev.FNReadResource("V009", strLang, "MSG"), "")
-                ' strAcctHead(0) is only a flag for a missing product here. It stops the account
-                ' lookup below from running.
-                strAcctHead(0) = "0"
+                ' The product flag stops the account lookup below from running.
+                strPrdValid(0) = "0"
             Else
             End If
             ' The account lookup needs a valid product, so it runs only when the product check
             ' passed.
-            If strAcctHead(0) = "-1" Then
+            If strPrdValid(0) = "-1" Then
                 'frame the parameterised list here
                 colParam = New Collection
                 colParam.Add(dsKeyFrmVal.Tables(0).Rows(0)("BrID"))
@@ -157,9 +156,9 @@ Public Class BL_Solatium
                 strReturnValue(0) = "0"
             End If
 
-            ' Folds the branch (strValDtChk), product and account flags into the one flag the
+            ' Folds the branch, product and account flags into the one flag the
             ' caller reads.
-            If (strReturnValue(0) = "0") Or (strAcctHead(0) = "0") Or (strValDtChk(0) = "0") Then
+            If (strReturnValue(0) = "0") Or (strPrdValid(0) = "0") Or (strBrValid(0) = "0") Then
 
                 strReturnValue(0) = "0"
             Else

@@ -60,16 +60,16 @@ Public Class BL_Topscores
         Dim consBrId As String
         Dim strBsnThrData As String() = New String(2) {}
         Dim strProductName As String
-        Dim strAcctName As String() = New String(2) {}
+        Dim strPrdValid As String() = New String(2) {}
         Dim strRetVal As String()
         Try
             dsKeyFlds = New DataSet
             strRetVal = New String(2) {}
-            strAcctName = New String(2) {}
+            strPrdValid = New String(2) {}
             strBsnThrData = New String(2) {}
             ' Status flags use "-1" for pass and "0" for fail; a refused branch marks strRetVal.
             strBsnThrData(0) = "-1"
-            strAcctName(0) = "-1"
+            strPrdValid(0) = "-1"
             ' All later steps read ColnEntVar and dsKeyFlds as loaded by this parse.
             objxml.FuncGetXMLString(strxml, ColnEntVar, dsKeyFlds, strerrmsg, _ScrXmlSchema)
             strscreen = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evScrId")
@@ -97,14 +97,13 @@ Public Class BL_Topscores
                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V012", "Validation", objttdev.FNReadResource("V012", strLang, "MSG"))
             End If
             Dim strPrdID As String = dsKeyFlds.Tables(0).Rows(0).Item("PrdID")
-            ' An empty product lookup means the product is unknown. strAcctName(0) serves only as
-            ' the product-failed flag.
+            ' An empty product lookup means the product is unknown.
             If objdal1.FnChkProductID(struniqueid, strPrdID) = "" Then
                 strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V009", "VALIDATION", objttdev.FNReadResource("V009", strLang:=strLang, strMsgType:="MSG"))
-                strAcctName(0) = "0"
+                strPrdValid(0) = "0"
             End If
             ' The account lookup runs only when the product check passed.
-            If strAcctName(0) = "-1" Then
+            If strPrdValid(0) = "-1" Then
                 colParam = New Collection()
                 colParam.Add(dsKeyFlds.Tables(0).Rows(0).Item("BrID"))
                 colParam.Add(dsKeyFlds.Tables(0).Rows(0).Item("PrdID"))
@@ -133,7 +132,7 @@ Public Class BL_Topscores
             Else
                 strBsnThrData(0) = "0"
             End If
-            If strBsnThrData(0) = "0" Or strAcctName(0) = "0" Or strRetVal(0) = "0" Then
+            If strBsnThrData(0) = "0" Or strPrdValid(0) = "0" Or strRetVal(0) = "0" Then
                 strRetVal(0) = "0"
             Else
                 strRetVal(0) = "-1"

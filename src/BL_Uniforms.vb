@@ -50,7 +50,7 @@ Public Class BL_Uniforms
     'Key field validation
     Public Function FnKeyvaldtn(ByVal strxml As String) As String()
         Dim arrData() As Collection
-        Dim GlHeadExist As Boolean
+        Dim bIsValidBrID As Boolean
         Dim StrBrID As String
         Dim ObjComm As DAL_SAMCommon
         Try
@@ -79,8 +79,8 @@ Public Class BL_Uniforms
             StrtblNm = "INT_tAcctMst"
             StrBrID = ds.Tables(0).Rows(0)("BrID")
             ObjComm = New DAL_SAMCommon
-            GlHeadExist = ObjComm.FnIsValidBrId(struniqueid, StrBrID, strOprBrID, strMnuID)
-            Select Case GlHeadExist
+            bIsValidBrID = ObjComm.FnIsValidBrId(struniqueid, StrBrID, strOprBrID, strMnuID)
+            Select Case bIsValidBrID
                 Case True
                 Case Else
                     strTmpFldLblVal(0) = "0"
@@ -114,7 +114,7 @@ Public Class BL_Uniforms
                     strTmpres = WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage.FnAssgnMsgParam(StrTmpParam, strTmpMsg)
                     strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V023", "VALIDATION", strTmpres, "")
                     strFldLblVal(0) = "0"
-                ElseIf strFldLblVal(0) = "0" And strOPRTN.ToString <> "N" Then
+                ElseIf strFldLblVal(0) = "0" And strOPRTN <> "N" Then
                     strerrmsg = objxml.FuncAppendMessage(strerrmsg, "V015", "VALIDATION", objttdev.FNReadResource("V015", strLang, "MSG"), "")
                 Else
                     strFldLblVal(0) = "-1"
