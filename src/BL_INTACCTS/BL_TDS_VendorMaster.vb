@@ -89,8 +89,6 @@ Public Class BL_TDS_VendorMaster
             Dim tbl As String = "SAM_tInstrType"
             Dim fldnm As String = "Code"
             'Check duplicity
-            'Check duplicity
-            'Check duplicity
             strResultStatus = objDal.Fn_schkInsInstrType(struniqueid, strCode)
             Dim Msgprm As String
             ' A status of "0" from the DAL means the code already exists.

@@ -265,7 +265,7 @@ Namespace INTACCTS.BL
                         ' Text that Convert.ToDateTime cannot parse with the current culture
                         ' throws, and the exception is rethrown.
                         If Convert.ToDateTime(dsDep.Tables(0).Rows(0).Item("MatDt")) < Convert.ToDateTime(strBusnDt) Then
-                            'matured date is checked with present date
+                            'matured date is checked with business date
                             StrLclRet(0) = "0"
                         End If
                     End If

@@ -165,7 +165,7 @@ Namespace INTACCTS.BL
                         ' Comparing with the business date lets a maturity date on that day pass.
                         ' Unparseable text throws and is rethrown.
                         If Convert.ToDateTime(dsDep.Tables(0).Rows(0).Item("MatDt")) < Convert.ToDateTime(strBusnDt) Then
-                            'matured date is checked with present date
+                            'matured date is checked with business date
                             StrLclRet(0) = "0"
                         End If
                     End If

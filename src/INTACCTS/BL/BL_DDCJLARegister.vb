@@ -132,7 +132,7 @@ Public Class BL_DDCJLARegister
             objXMLMsg.FuncGetXMLString(strxml, ColnEntVar, dsDep, StrErrMsg, XMLSchema)
             strMnuID = objBSyGen.FnRtnEntColValue(ColnEntVar, "evMnuId")
             strBusnDt = objBSyGen.FnRtnEntColValue(ColnEntVar, "evBusnsDt")
-            'Validate the Maturity Date Less than Today
+            'Validate the Maturity Date Less than Business Date
             If strMnuID = "" Then
 
 

@@ -133,7 +133,7 @@ Public Class BL_DelegatioOfLoanSanctioning
             objXMLMsg.FuncGetXMLString(strxml, ColnEntVar, dsDep, StrErrMsg, XMLSchema)
             strMnuID = objBSyGen.FnRtnEntColValue(ColnEntVar, "evMnuId")
             strBusnDt = objBSyGen.FnRtnEntColValue(ColnEntVar, "evBusnsDt")
-            'Validate the Maturity Date Less than Today
+            'Validate the Maturity Date Less than Business Date
             If strMnuID = "" Then
 
 

@@ -11,7 +11,7 @@ Imports WELNONO.DAL_INTACCTS.DAL_PanelValuers
 #End Region
 Namespace INTACCTS.BL
 ''' <summary>
-''' Validates fixed-deposit key fields and records taken from request XML. Each public method
+''' Validates file review register key fields and records taken from request XML. Each public method
 ''' returns two elements: a status, where "-1" means passed and "0" means failed, and then the
 ''' rebuilt XML carrying any validation messages.
 ''' </summary>

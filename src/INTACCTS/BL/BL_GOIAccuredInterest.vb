@@ -70,7 +70,7 @@ Public Class BL_GOIAccuredInterest
         End Try
     End Function
     ''' <summary>
-    ''' Without a menu ID, a MatDt earlier than the server's current date fails. A blank MatDt skips
+    ''' Without a menu ID, a MatDt earlier than the business date fails. A blank MatDt skips
     ''' the check.
     ''' </summary>
     Public Function FnRecordValdtion(ByVal strxml As String) As String()

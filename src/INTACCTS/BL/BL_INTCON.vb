@@ -187,7 +187,7 @@ Public Class BL_INTCON
             strMnuID = objBSyGen.FnRtnEntColValue(ColnEntVar, "evMnuId")
             strBusnDt = objBSyGen.FnRtnEntColValue(ColnEntVar, "evBusnsDt")
             If strMnuID = "" Then
-                'Maturity Date<Current Date
+                'Maturity Date<Business Date
                 If dsDep.Tables(0).Rows(0).Item("MatDt") <> "" Then
                     ' Convert.ToDateTime parses with the current culture, so MatDt must be in the
                     ' server's date format. The business date has no time part and the test is

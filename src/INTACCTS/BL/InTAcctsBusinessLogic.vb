@@ -208,8 +208,6 @@ Public Class BL_CCLEXPREG
             objXMLMsg.FuncGetXMLString(strxml, ColnEntVar, dsDep, StrErrMsg, XMLSchema)
             'Collecting the additional Information into Variable
             strMnuID = objBSyGen.FnRtnEntColValue(ColnEntVar, "evMnuId")
-            ' The business date is read here but the maturity test below compares against the
-            ' local date.
             strBusnDt = objBSyGen.FnRtnEntColValue(ColnEntVar, "evBusnsDt")
             If strMnuID = "" Then
                 If dsDep.Tables(0).Rows(0)("MatDt") <> "" Then
