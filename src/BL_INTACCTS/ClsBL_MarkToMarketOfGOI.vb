@@ -47,7 +47,6 @@ Public Class ClsBL_MarkToMarketOfGOI
             Dim dsxml As New DataSet
             Dim eleval() As Collection
             Dim strret(2) As String
-            ReDim strret(2)
             objxml.FuncGetXMLString(strxml, eleval, dsxml, strerrmsg, _ScrXmlSchema)
             strScreen = objWELNONOGEN.FnRtnEntColValue(eleval, "evMnuId")
             strcrtdby = objWELNONOGEN.FnRtnEntColValue(eleval, "evUsrId")
@@ -115,7 +114,6 @@ Public Class ClsBL_MarkToMarketOfGOI
             Dim strcksum As String
             Dim dsxml As New DataSet, dstmp As New DataSet
             Dim strRetval(2) As String
-            ReDim strRetVal(2)
             objxml.FuncGetXMLString(strxml, eleval, dsxml, strerrmsg, _ScrXmlSchema)
             strcksum = CType(dsxml.Tables("TBLCONTROL").Rows(0)("CheckSum"), String)
             If strcksum <> "" Then

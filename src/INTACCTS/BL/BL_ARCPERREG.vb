@@ -134,21 +134,21 @@ Public Class BL_ARCPERREG
             ' no state between requests.
             Dim DsChk As New DataSet
             Dim strRet(2), strRtn(2) As String
-            Dim objRcp As New clsXMLMessage
+            Dim objXMLMsg As New clsXMLMessage
             Dim strUsrId, strLogDt, strDateTime As String
             Dim strMnuid As String
 
-            Dim xMNode As Collection()
+            Dim ColnEntVar As Collection()
 
-            objRcp.FuncGetXMLString(strxml, xMNode, DsChk, StrErrMsg, ScrXmlSchema)
+            objXMLMsg.FuncGetXMLString(strxml, ColnEntVar, DsChk, StrErrMsg, ScrXmlSchema)
 
-            strMnuid = objWELNONOGEN.FnRtnEntColValue(xMNode, "evMnuId")
-            strUsrId = objWELNONOGEN.FnRtnEntColValue(xMNode, "evUsrId")
-            strLogDt = objWELNONOGEN.FnRtnEntColValue(xMNode, "evLogDt")
-            strDateTime = objWELNONOGEN.FnRtnEntColValue(xMNode, "evDateTime")
+            strMnuid = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evMnuId")
+            strUsrId = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrId")
+            strLogDt = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evLogDt")
+            strDateTime = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evDateTime")
             ' This overwrites the class-level language, so later calls on this instance read the
             ' V009, V012 and V015 texts in the user's browser language instead of en-US.
-            strLang = objWELNONOGEN.FnRtnEntColValue(xMNode, "evUsrBrwLang")
+            strLang = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
 
             If strRet(0) = "0" Then
                 strRet(0) = "0"
@@ -156,7 +156,7 @@ Public Class BL_ARCPERREG
                 strRet(0) = "-1"
             End If
 
-            strRet(1) = objRcp.FuncSetXMLString(xMNode, DsChk, StrErrMsg)
+            strRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, DsChk, StrErrMsg)
             Return strRet
 
 
@@ -169,24 +169,23 @@ Public Class BL_ARCPERREG
         Try
             Dim dsChk As New DataSet
             Dim strRet(2), strRtn(2) As String
-            Dim objRcp As New clsXMLMessage
+            Dim objXMLMsg As New clsXMLMessage
 
-            Dim xMNode As Collection()
-            objRcp.FuncGetXMLString(strxml, xMNode, dsChk, StrErrMsg, ScrXmlSchema)
-            ' Holds the menu ID read from evMnuId.
-            Dim strRecordStatus As String = objWELNONOGEN.FnRtnEntColValue(xMNode, "evMnuId")
-            Dim strUsrId As String = objWELNONOGEN.FnRtnEntColValue(xMNode, "evUsrId")
-            Dim strLogDt As String = objWELNONOGEN.FnRtnEntColValue(xMNode, "evLogDt")
-            Dim strDateTime As String = objWELNONOGEN.FnRtnEntColValue(xMNode, "evDateTime")
+            Dim ColnEntVar As Collection()
+            objXMLMsg.FuncGetXMLString(strxml, ColnEntVar, dsChk, StrErrMsg, ScrXmlSchema)
+            Dim strMnuid As String = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evMnuId")
+            Dim strUsrId As String = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrId")
+            Dim strLogDt As String = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evLogDt")
+            Dim strDateTime As String = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evDateTime")
             ' Like the key check, this changes the language used for messages by later calls on
             ' this instance.
-            strLang = objWELNONOGEN.FnRtnEntColValue(xMNode, "evUsrBrwLang")
+            strLang = objWELNONOGEN.FnRtnEntColValue(ColnEntVar, "evUsrBrwLang")
 
             If strRtn(0) = "0" Then
 
                 strRtn(0) = "0"
                 strRtn(1) = StrErrMsg
-                strRtn(1) = objRcp.FuncSetXMLString(xMNode, dsChk, StrErrMsg)
+                strRtn(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsChk, StrErrMsg)
 
             End If
 
@@ -197,7 +196,7 @@ Public Class BL_ARCPERREG
                 strRet(0) = "-1"
             End If
 
-            strRet(1) = objRcp.FuncSetXMLString(xMNode, dsChk, StrErrMsg)
+            strRet(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsChk, StrErrMsg)
             Return strRet
 
 

@@ -171,7 +171,7 @@ Public Class BL_FORECLO
         Try
             Dim ColnEntVar() As Collection
             Dim strResult() As String = New String(2) {}
-            Dim IntResult() As String = New String(2) {}
+            Dim strRetVal() As String = New String(2) {}
             Dim dsData As New DataSet
             Dim objXMLMsg As New WELNONOFRW.FRW.TTXMLMessage.clsXMLMessage
             Dim strEvent As String
@@ -197,12 +197,12 @@ Public Class BL_FORECLO
 
 
             If strResult(0) = "0" Then
-                IntResult(0) = "0"
+                strRetVal(0) = "0"
             Else
-                IntResult(0) = "-1"
+                strRetVal(0) = "-1"
             End If
-            IntResult(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsData, StrErrMsg)
-            Return IntResult
+            strRetVal(1) = objXMLMsg.FuncSetXMLString(ColnEntVar, dsData, StrErrMsg)
+            Return strRetVal
         Catch ex As Exception
             Throw
         End Try

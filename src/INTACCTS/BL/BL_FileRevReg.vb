@@ -162,7 +162,7 @@ Public Class BL_FileRevReg
             strBusnDt = objBSyGen.FnRtnEntColValue(ColnEntVar, "evBusnsDt")
 
             ' Only requests with an empty menu id get the maturity date check.
-            If CStr(strMnuID) = "" Then
+            If strMnuID = "" Then
                 ' An empty maturity date skips the check and leaves the status at -1.
                 If dsDep.Tables(0).Rows(0)("MatDt") <> "" Then
                     ' The business date has no time part, so a maturity date equal to it passes.
@@ -195,7 +195,7 @@ Public Class BL_FileRevReg
             Dim strHdrDet As String
             ' These names choose the header fields, and the key checks read exactly these three.
             Dim strHdrInLine As String = "BrID,PrdID,AcctID"
-            Dim intModCnt As Integer = dsDep.Tables("TBLCONTROL").Rows(0)("HdrCnt")
+            Dim intHdrCnt As Integer = dsDep.Tables("TBLCONTROL").Rows(0)("HdrCnt")
             strHdrDet = objBsnscmp.FnGenHdrDetails(strUniqueID, strBsnsXML, strHdrInLine, strOprBrID, "", "", "")
             'Return the header details dataset
 

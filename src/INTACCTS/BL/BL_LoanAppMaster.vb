@@ -215,12 +215,12 @@ Public Class BL_LoanAppMaster
     ''' </summary>
     Private Function FnBuildHdrXML(ByVal strUniqueID As String, ByVal strBsnsXML As String, ByVal strOprBrID As String) As DataSet
         Try
-            Dim intColCnt As Integer
+            Dim intHdrCnt As Integer
             ' FnKeyFieldValdtion reads these three names from the header row, so the list must
             ' keep them.
-            Dim strXPath As String = "BrID,PrdID,AcctID"
-            intColCnt = dsDep.Tables("TBLCONTROL").Rows(0).Item("HdrCnt")
-            Return objTDll.FnXMLToDS(objBsnscmp.FnGenHdrDetails(strUniqueID, strBsnsXML, strXPath, strOprBrID, "", "", ""), "")
+            Dim strHdrFields As String = "BrID,PrdID,AcctID"
+            intHdrCnt = dsDep.Tables("TBLCONTROL").Rows(0).Item("HdrCnt")
+            Return objTDll.FnXMLToDS(objBsnscmp.FnGenHdrDetails(strUniqueID, strBsnsXML, strHdrFields, strOprBrID, "", "", ""), "")
         Catch ex As Exception
             Throw
         End Try

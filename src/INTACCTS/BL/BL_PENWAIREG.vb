@@ -157,10 +157,10 @@ Public Class BL_PENWAIREG
     ''' </summary>
     Private Function FnBuildHdrXML(ByVal strUniqueID As String, ByVal strBsnsXML As String, ByVal strOprBrID As String) As DataSet
         Try
-            Dim strWhrClause As String, intHdrCnt As Integer
-            strWhrClause = "BrID,PrdID,AcctID"
+            Dim strHdrFields As String, intHdrCnt As Integer
+            strHdrFields = "BrID,PrdID,AcctID"
             intHdrCnt = dsDep.Tables("TBLCONTROL").Rows(0)("HdrCnt")
-            Return objTDll.FnXMLToDS(objBsnscmp.FnGenHdrDetails(strUniqueID, strBsnsXML, strWhrClause, strOprBrID))
+            Return objTDll.FnXMLToDS(objBsnscmp.FnGenHdrDetails(strUniqueID, strBsnsXML, strHdrFields, strOprBrID))
         Catch ex As Exception
             Throw
         End Try

@@ -314,7 +314,7 @@ Namespace INTACCTS.BL
                 ' value throws.
                 iHdrCnt = CType(dsDep.Tables("TBLCONTROL").Rows(0)("HdrCnt"), Integer)
 
-                Return objTDll.FnXMLToDS((objBsnscmp.FnGenHdrDetails(strUniqueID, strBsnsXML, strHdrs, strOprBrID)))
+                Return objTDll.FnXMLToDS(objBsnscmp.FnGenHdrDetails(strUniqueID, strBsnsXML, strHdrs, strOprBrID))
 
             Catch ex As Exception
                 Throw

@@ -307,7 +307,7 @@ Public Class BL_SanAftPerHO
             ' Needs an integer HdrCnt in the first TBLCONTROL row, or this throws.
             iHdrCnt = CType(dsDep.Tables("TBLCONTROL").Rows(0)("HdrCnt"), Integer)
 
-            Return objTDll.FnXMLToDS((objBsnscmp.FnGenHdrDetails(strUniqueID, strBsnsXML, strHdrs, strOprBrID)))
+            Return objTDll.FnXMLToDS(objBsnscmp.FnGenHdrDetails(strUniqueID, strBsnsXML, strHdrs, strOprBrID))
 
         Catch ex As Exception
             Throw

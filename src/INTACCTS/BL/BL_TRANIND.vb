@@ -208,11 +208,9 @@ Public Class BL_TRANIND
     ''' </summary>
     Private Function FnBuildHdrXML(ByVal strUniqueID As String, ByVal strBsnsXML As String, ByVal strOprBrID As String) As DataSet
         Try
-            Dim tmpDs As DataSet
             Dim strAcctKeyFlds As String = "BrID,PrdID,AcctID"
             Dim intHdrCnt As Integer = dsDep.Tables("TBLCONTROL").Rows(0).Item("HdrCnt")
-            tmpDs = objTDll.FnXMLToDS(objBsnscmp.FnGenHdrDetails(strUniqueID, strBsnsXML, strAcctKeyFlds, strOprBrID, "", "", ""), "")
-            Return tmpDs
+            Return objTDll.FnXMLToDS(objBsnscmp.FnGenHdrDetails(strUniqueID, strBsnsXML, strAcctKeyFlds, strOprBrID, "", "", ""), "")
         Catch ex As Exception
             Throw
         End Try

@@ -202,7 +202,7 @@ Public Class ClsBL_FixedDepositForOtherbank
             strBusnDt = objBSyGen.FnRtnEntColValue(ColnEntVar, "evBusnsDt")
 
             ' Only requests with an empty menu id get the maturity date check.
-            If CStr(strMnuID) = "" Then
+            If strMnuID = "" Then
                 ' An empty maturity date skips the check and leaves the status at -1.
                 If dsDep.Tables(0).Rows(0)("MatDt") <> "" Then
                     ' The business date has no time part, so a maturity date equal to it passes.
@@ -235,7 +235,7 @@ Public Class ClsBL_FixedDepositForOtherbank
             Dim strHdrDet As String
             ' These names choose the header fields, and the key checks read exactly these three.
             Dim strHdrInLine As String = "BrID,PrdID,AcctID"
-            Dim intModCnt As Integer = dsDep.Tables("TBLCONTROL").Rows(0)("HdrCnt")
+            Dim intHdrCnt As Integer = dsDep.Tables("TBLCONTROL").Rows(0)("HdrCnt")
             strHdrDet = objBsnscmp.FnGenHdrDetails(strUniqueID, strBsnsXML, strHdrInLine, strOprBrID, "", "", "")
             'Return the header details dataset
 
@@ -252,7 +252,7 @@ Public Class ClsBL_FixedDepositForOtherbank
     Public Function FnChkExists(ByVal strUniqueid As String, ByVal strxml As String) As String()
         Try
             Dim objDSTax As New DataSet
-            Dim StrEntTrcV() As Collection
+            Dim colLclEntVar() As Collection
             Dim strUsrID, strLogDt, strDateTime, strBrwLang As String
             Dim strMnuID As String
             Dim strArr(2), strArr1(2) As String
@@ -262,22 +262,22 @@ Public Class ClsBL_FixedDepositForOtherbank
 
             Dim objXMLMsg As New FRW.TTXMLMessage.clsXMLMessage
 
-            objXMLMsg.FuncGetXMLString(strxml, StrEntTrcV, objDSTax, StrErrMsg, ScrXmlSchema)
+            objXMLMsg.FuncGetXMLString(strxml, colLclEntVar, objDSTax, StrErrMsg, ScrXmlSchema)
 
-            strMnuID = objWELNONOGEN.FnRtnEntColValue(StrEntTrcV, "evMnuId")
-            strUsrID = objWELNONOGEN.FnRtnEntColValue(StrEntTrcV, "evUsrId")
-            strLogDt = objWELNONOGEN.FnRtnEntColValue(StrEntTrcV, "evLogDt")
-            strDateTime = objWELNONOGEN.FnRtnEntColValue(StrEntTrcV, "evDateTime")
+            strMnuID = objWELNONOGEN.FnRtnEntColValue(colLclEntVar, "evMnuId")
+            strUsrID = objWELNONOGEN.FnRtnEntColValue(colLclEntVar, "evUsrId")
+            strLogDt = objWELNONOGEN.FnRtnEntColValue(colLclEntVar, "evLogDt")
+            strDateTime = objWELNONOGEN.FnRtnEntColValue(colLclEntVar, "evDateTime")
             ' Sets the shared language field, which affects message text in later calls on this
             ' instance.
-            strLang = objWELNONOGEN.FnRtnEntColValue(StrEntTrcV, "evUsrBrwLang")
+            strLang = objWELNONOGEN.FnRtnEntColValue(colLclEntVar, "evUsrBrwLang")
 
             'To check the Hierarchy Based Mode
             If strArr(0) = "0" Then
 
                 strArr(0) = "0"
                 strArr(1) = StrErrMsg
-                strArr(1) = objXMLMsg.FuncSetXMLString(StrEntTrcV, objDSTax, StrErrMsg)
+                strArr(1) = objXMLMsg.FuncSetXMLString(colLclEntVar, objDSTax, StrErrMsg)
             End If
 
             'To set the Return Value
@@ -288,7 +288,7 @@ Public Class ClsBL_FixedDepositForOtherbank
             End If
 
             ' The returned XML comes from the local parse and the shared StrErrMsg.
-            strArr1(1) = objXMLMsg.FuncSetXMLString(StrEntTrcV, objDSTax, StrErrMsg)
+            strArr1(1) = objXMLMsg.FuncSetXMLString(colLclEntVar, objDSTax, StrErrMsg)
             Return strArr1
         Catch ex As Exception
             Throw
